@@ -1,0 +1,1751 @@
+using System;
+using System.IO;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using Autodesk.Revit.UI;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Events;
+using Autodesk.Revit.ApplicationServices;
+using Autodesk.Revit.Attributes;
+using System.Drawing;
+using System.Windows.Media.Imaging;
+using Autodesk.Revit.DB.ExtensibleStorage;
+using System.Text;
+
+using System.Windows.Interop;
+
+using Microsoft.VisualBasic;
+using System.Reflection;
+using System.Linq;
+using ExtensibleStorage;
+using Ribbon;
+
+using RFwebsite;
+namespace Revit.GARRILOR
+{
+    [TransactionAttribute(TransactionMode.Manual)]
+    [RegenerationAttribute(RegenerationOption.Manual)]
+    [JournalingAttribute(JournalingMode.NoCommandData)]
+    public class GARRILORRibbon : IExternalApplication
+    {
+
+        const string VersionYear = "2019";
+        private static string UserAppDataPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+        private static string AppDataPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+        private static string MyDocsPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+
+        #region ActiveWindow
+
+        //Get current Revit or other window title
+        [System.Runtime.InteropServices.DllImport("user32.dll")]
+        private static extern IntPtr GetForegroundWindow();
+
+        [System.Runtime.InteropServices.DllImport("user32.dll")]
+        private static extern int GetWindowText(IntPtr hWnd, System.Text.StringBuilder text, int count);
+
+        /// <summary>
+        /// Return the title of current active window
+        /// </summary>
+        /// <returns></returns>
+        private string GetActiveWindowTitle()
+        {
+            IntPtr hWnd = System.IntPtr.Zero;
+            System.Text.StringBuilder sb = new System.Text.StringBuilder(256);
+            hWnd = GetForegroundWindow();
+
+            if (GetWindowText(hWnd, sb, 256) > 0)
+            {
+                return sb.ToString();
+            }
+            return null;
+        }
+        #endregion
+        //Called at startup
+        public Result OnStartup(UIControlledApplication application)
+        {
+            try
+            {
+                //Remove RF Tools settings and addin if the install manager created them but has since been removed
+                string RFToolsInstallManagerAddInFilePath2019 = AppDataPath + "\\Autodesk\\ApplicationPlugins\\ZenvaRexToolsInstallManager2019.bundle" + "\\" + "ZenvaRexToolsInstallManager2019.addin";
+                string RFToolsCU2019SettingsFilePath = MyDocsPath + "\\RFTools Files\\" + "RFSettings.ini";
+
+                if (File.Exists(RFToolsInstallManagerAddInFilePath2019) == false && FileRoutines.GetValueFromUpdateIni("CreatedByInstallManager2019", RFToolsCU2019SettingsFilePath) == "True")
+                {
+                    //Delete RFTools settings ini and addin
+                    try
+                    {
+                        File.Delete(RFToolsCU2019SettingsFilePath);
+
+                        string RFToolsCU2019AddInFilePath = UserAppDataPath + "\\Autodesk\\Revit\\Addins\\2019" + "\\" + "ZenvarexToolsForRevit2019" + ".addin";
+                        File.Delete(RFToolsCU2019AddInFilePath);
+                    }
+                    catch (Exception)
+                    {
+
+                    }
+                }
+
+                else
+                {
+                    //Create the GARRILOR ribbon
+                    CreateGARRILORRibbon(application);
+                }
+
+                //Register for Revit's OnOpen event 
+                ControlledApplication ctrlApp = application.ControlledApplication;
+                if (null != ctrlApp)
+                {
+                    ctrlApp.DocumentOpened += new EventHandler<DocumentOpenedEventArgs>(this.OnOpen);
+                }
+
+                return Result.Succeeded;
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(ex.ToString(), "Ribbon");
+                return Result.Failed;
+            }
+        }
+
+        public void OnOpen(object obj, DocumentOpenedEventArgs args)
+        {
+            Autodesk.Revit.ApplicationServices.Application app = obj as Autodesk.Revit.ApplicationServices.Application;
+            Autodesk.Revit.UI.UIApplication uiApp = new Autodesk.Revit.UI.UIApplication(app);
+
+            Autodesk.Revit.UI.UIApplication uiApp2 = uiApp;
+
+            Autodesk.Revit.UI.UIDocument uidoc = uiApp2.ActiveUIDocument;
+            Autodesk.Revit.DB.Document docTest = uidoc.Document;
+
+            bool ReadyForDXL = CheckIfUpdatedExcelFilesExist(docTest);
+
+            if (ReadyForDXL)
+            {
+                DialogResult dialogResultExcelCheck = System.Windows.Forms.MessageBox.Show("One or more Excel files has been updated since last imported.  Would you like to open DraftXL to review?", "DraftXL: Updated Excel Files Found", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
+
+                if (dialogResultExcelCheck == DialogResult.Yes)
+                {
+                    string TypeString1 = "Revit.GARRILOR.DXL";
+
+                    string Path2019Addins = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Addins.dll");
+
+                    Assembly dllAssembly2019Addins = Assembly.LoadFrom(@Path2019Addins);
+                    Object dllInstance2019Addins = dllAssembly2019Addins.CreateInstance(TypeString1);
+
+                    dllInstance2019Addins.GetType().InvokeMember("ExecuteOnStartup", System.Reflection.BindingFlags.InvokeMethod, null, dllInstance2019Addins, new object[] { uiApp });
+                }
+            }
+        }
+
+        public bool CheckIfUpdatedExcelFilesExist(Document MyDoc)
+        {
+            //Check for updated Excel files
+            string FilePathToRead = GetDraftXLFilePath(MyDoc);
+            if (FilePathToRead == null)
+            {
+                return false;
+            }
+            else if (FilePathToRead == "")
+            {
+                return false;
+            }
+            if (File.Exists(FilePathToRead))
+            {
+                string[] Filelines = System.IO.File.ReadAllLines(FilePathToRead);
+
+                //Figure out updated files
+                foreach (string line in Filelines)
+                {
+                    string[] ParamArray = line.Split(new char[] { '\t' });
+                    string FilePath = ParamArray[0];
+                    string DateStit = "";
+                    try
+                    {
+                        DateStit = ParamArray[4];
+                    }
+                    catch (Exception)
+                    {
+
+                    }
+
+                    string Newtime = "";
+
+                    string FilePathFixed = FilePath;
+
+                    if (FilePath.StartsWith("%UserProfile%"))
+                    {
+                        string UserProfilePath = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile);
+                        FilePathFixed = FilePath.Replace("%UserProfile%", UserProfilePath);
+                    }
+
+                    //Report if it doesn't exist
+                    if (File.Exists(FilePathFixed) == false)
+                    {
+                        return true;
+                    }
+                    else
+                    {
+                        try
+                        {
+                            FileInfo MyFileInfo = new FileInfo(FilePathFixed);
+                            DateTime myDTLastWrite = MyFileInfo.LastWriteTime;
+
+                            string[] DateParam = DateStit.Split(new char[] { '_' });
+
+                            string DYear = DateParam[0];
+                            string DMonth = DateParam[1];
+                            string DDay = DateParam[2];
+
+                            string DHour = DateParam[3];
+                            string DMinute = DateParam[4];
+                            string DSecond = DateParam[5];
+
+                            DateTime LastOpenedtime = new DateTime(Convert.ToInt32(DYear), Convert.ToInt32(DMonth), Convert.ToInt32(DDay), Convert.ToInt32(DHour), Convert.ToInt32(DMinute), Convert.ToInt32(DSecond));
+
+                            int value = DateTime.Compare(LastOpenedtime, myDTLastWrite);
+
+                            switch (value)
+                            {
+                                case -1:
+                                    //Old
+                                    return true;
+                                case 1:
+                                    //New
+                                    break;
+                                case 0:
+                                    //Same
+                                    break;
+                                default:
+                                    break;
+                            }
+                        }
+                        catch (Exception)
+                        {
+                            Newtime = "Unknown";
+                        }
+                    }
+
+                }
+
+            }
+            else
+            {
+                return false;
+            }
+
+            return false;
+        }
+
+        #region GetDXLFilePath
+
+        private string GetDraftXLFilePath(Document MyDoc)
+        {
+            string FilesDirectory;
+            //WORKSHARING - CHANGE PATHNAME
+            string SharedCentralName = null;
+            if (MyDoc.IsWorkshared)
+            {
+                ModelPath modelPath = MyDoc.GetWorksharingCentralModelPath();
+                if (modelPath != null) SharedCentralName = ModelPathUtils.ConvertModelPathToUserVisiblePath(modelPath);
+            }
+
+            string PathName = MyDoc.PathName;
+            string PathNameToUse = "";
+            if (SharedCentralName != null) PathNameToUse = SharedCentralName; else PathNameToUse = PathName;
+
+            //Get Excel files folder
+            string FileName = Path.GetFileName(PathNameToUse);
+            if (FileName.Length > 4)
+            {
+                FileName = FileName.Substring(0, FileName.Length - 4);
+            }
+
+            FilesDirectory = Path.GetDirectoryName(PathNameToUse);
+
+            if (Strings.Right(FilesDirectory, 1) != "\\") FilesDirectory = FilesDirectory + "\\";
+
+            //Figure out Project folder for RF Tools Files (if not local)
+            string RFSharedFilesDirPath = "";
+
+
+            try
+            {
+
+                // Variable name : schema name usually no spaces 
+                SchemaBuilder schemaBuilder = new SchemaBuilder(new Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD"));
+
+                // set read and write access, which addin will have read and write access
+                schemaBuilder.SetReadAccessLevel(AccessLevel.Public);
+                schemaBuilder.SetWriteAccessLevel(AccessLevel.Application);
+
+                schemaBuilder.SetVendorId("RUSH");
+
+                // create a field to store data
+                FieldBuilder fieldBuilder = schemaBuilder.AddSimpleField("RFSharedFilesPath", typeof(string));
+
+                schemaBuilder.SetSchemaName("RFProjects");
+
+                // finish building the schema 
+                Schema schema = schemaBuilder.Finish();
+
+                Autodesk.Revit.DB.ExtensibleStorage.Entity entity = new Autodesk.Revit.DB.ExtensibleStorage.Entity(schema);
+
+                // The semantic, or data content, to be placed in the field is a single name (type string). The field can be accessed using the RFSharedFilesPath function.
+                Field fieldRFSharedFilesPath = schema.GetField("RFSharedFilesPath");
+
+                //Check for ini value on project to select folder
+                Entity getProjectInformationSchemaEntity = MyDoc.ProjectInformation.GetEntity(schema);
+
+                if (getProjectInformationSchemaEntity != null)
+                {
+                    if (getProjectInformationSchemaEntity.Schema != null)
+                    {
+                        //makes sure the field contains some string
+                        try
+                        {
+                            RFSharedFilesDirPath = getProjectInformationSchemaEntity.Get<string>(fieldRFSharedFilesPath);
+                            if (RFSharedFilesDirPath.StartsWith("%UserProfile%"))
+                            {
+                                string UserProfilePath = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile);
+                                RFSharedFilesDirPath = RFSharedFilesDirPath.Replace("%UserProfile%", UserProfilePath);
+                            }
+                            FilesDirectory = RFSharedFilesDirPath;
+                            if (Strings.Right(FilesDirectory, 1) != "\\") FilesDirectory = FilesDirectory + "\\";
+                        }
+                        catch (Exception)
+                        {
+                            //Do Nothing
+                        }
+
+                    }
+
+                }
+            }
+            catch (Exception)
+            {
+
+            }
+
+            if (RFSharedFilesDirPath == null) RFSharedFilesDirPath = "";
+
+            if (RFSharedFilesDirPath == "")
+            {
+                if (Directory.Exists(FilesDirectory) == false)
+                {
+                    return "";
+                }
+            }
+
+            //Check if Files Folder exists
+            if (Directory.Exists(FilesDirectory) == false)
+            {
+                return "";
+            }
+            else
+            {
+                //DXL Option enabled
+                string DraftXLFilePath = FilesDirectory + "DraftXLProjectFiles_" + FileName + ".txt";
+                return DraftXLFilePath;
+            }
+        }
+
+        #endregion
+        //Called at exit of Revit
+        public Result OnShutdown(UIControlledApplication application)
+        {
+            int DeleteCache = 1;
+
+            //If on Garnetra network - Check for Garnetra ini file path with updates
+            if (Environment.UserDomainName.ToUpper().Contains("GARNETRA2"))
+            {
+                CheckRibbonUpdates();
+
+            }
+            else
+            {
+                string personalF2 = null;
+                personalF2 = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+
+                //Installed versions
+                string LocalXfmrVersion = null;
+                string LocalAddInsVersion = null;
+                string LocalBridgeVersion = null;
+                string LocalFormGraphVersion = null;
+                string LocalRibbonVersion = null;
+
+                //Available versions
+                string WebXfmrVersion = null;
+                string WebAddInsVersion = null;
+                string WebBridgeVersion = null;
+                string WebFormGraphVersion = null;
+                string WebRibbonVersion = null;
+
+                //Create Revit User Settings Directory
+                string RibboncsPath2 = null;
+                RibboncsPath2 = personalF2 + "\\RFTools Files\\Updates\\";
+                Directory.CreateDirectory(RibboncsPath2);
+
+                //Retrieve Version from Update ini
+                string IniFile2 = null;
+                IniFile2 = RibboncsPath2 + "Updates" + VersionYear + ".ini";
+
+                //Check if INI file exists already
+                if (File.Exists(IniFile2))
+                {
+                    //Reads current INI set
+                    LocalXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", IniFile2);
+                    LocalAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", IniFile2);
+                    LocalBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", IniFile2);
+                    LocalFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", IniFile2);
+                    LocalRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", IniFile2);
+                }
+                else
+                {
+                    //Create ini file if does not exist with version
+                    FileRoutines.CreateNewUpdateIni();
+
+                    //Read new ini
+                    LocalXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", IniFile2);
+                    LocalAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", IniFile2);
+                    LocalBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", IniFile2);
+                    LocalFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", IniFile2);
+                    LocalRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", IniFile2);
+                }
+
+                //Check for Web Updater
+                string WebIniFilePath2 = null;
+                WebIniFilePath2 = RibboncsPath2 + "WebUpdates" + VersionYear + ".ini";
+
+                //Web file gives year of version, year of update, name, which version (file name)
+
+                //First try read in INI Setting
+                try
+                {
+                    using (System.Net.WebClient client = new System.Net.WebClient())
+                    {
+                        client.Proxy = System.Net.WebRequest.DefaultWebProxy;
+                        client.Proxy.Credentials = System.Net.CredentialCache.DefaultCredentials;
+                        client.DownloadFile("https://www.zenvarexprojects.com/updates/WebUpdates" + VersionYear + ".ini", WebIniFilePath2);
+                    }
+
+                }
+                catch (Exception)
+                {
+
+                }
+
+                //Check for User Settings file
+                string versionString = "Temp";
+
+                if (File.Exists(WebIniFilePath2))
+                {
+                    //Get versions from web file
+                    WebXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", WebIniFilePath2);
+                    WebAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", WebIniFilePath2);
+                    WebBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", WebIniFilePath2);
+                    WebFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", WebIniFilePath2);
+                    WebRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", WebIniFilePath2);
+
+                    //Create version temp which includes versions
+                    versionString = WebXfmrVersion + WebAddInsVersion + WebBridgeVersion + WebFormGraphVersion + WebRibbonVersion;
+
+                }
+                else
+                {
+                    //Give example version
+                    WebXfmrVersion = "2.0.0.12";
+                    WebAddInsVersion = "2.0.0.12";
+                    WebBridgeVersion = "2.0.0.04";
+                    WebFormGraphVersion = "1.0.0.01";
+                    WebRibbonVersion = "2.0.0.04";
+                }
+
+                //Read settings ini
+                string IniFilePath3ini = personalF2 + "\\RFTools Files\\" + "RFSettings.ini";
+
+                string IniFilePath3SkipVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "UpdateVersionToSkip", IniFilePath3ini);
+
+                //If it's the skip version - no reason to continue
+                if (versionString == IniFilePath3SkipVersion)
+                {
+                    return Result.Succeeded;
+                }
+
+                //For newer versions - Use array
+                string[] filePaths3 = null;
+
+                const int Size = 1;
+                Array.Resize(ref filePaths3, Size);
+
+                int put = 0;
+                put = 0;
+
+                //SEE IF FILES ARE NEWER
+
+                //ParameterTransformer
+                if (WebXfmrVersion.CompareTo(LocalXfmrVersion) > 0)
+                {
+                    Array.Resize(ref filePaths3, put + 1);
+                    filePaths3[put] = VersionYear + "ParameterXfmr" + ".dll";
+                    put++;
+                }
+
+                //AddIns
+                if (WebAddInsVersion.CompareTo(LocalAddInsVersion) > 0)
+                {
+                    Array.Resize(ref filePaths3, put + 1);
+                    filePaths3[put] = VersionYear + "AddIns" + ".dll";
+                    put++;
+                }
+
+                //Bridge
+                if (WebBridgeVersion.CompareTo(LocalBridgeVersion) > 0)
+                {
+                    Array.Resize(ref filePaths3, put + 1);
+                    filePaths3[put] = VersionYear + "Bridge" + ".dll";
+                    put++;
+                }
+
+                //Formgraph
+                if (WebFormGraphVersion.CompareTo(LocalFormGraphVersion) > 0)
+                {
+                    Array.Resize(ref filePaths3, put + 1);
+                    filePaths3[put] = VersionYear + "FormGraph" + ".dll";
+                    put++;
+                }
+
+                //Ribbon
+                bool RibbonUpdated = false;
+                if (WebRibbonVersion.CompareTo(LocalRibbonVersion) > 0)
+                {
+                    Array.Resize(ref filePaths3, put + 1);
+                    filePaths3[put] = VersionYear + "Ribbon" + ".dll";
+                    put++;
+
+                    RibbonUpdated = true;
+                }
+
+                if (put == 0)
+                {
+                    return Result.Succeeded;
+                }
+
+                DialogResult dialogResultUpdateExit = System.Windows.Forms.MessageBox.Show("New features for ZenvaRex Tools for Revit are now available.  Would you like to update now?" + "\n\n" + "Release notes are available using the documentation button or on www.zenvarexprojects.com", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
+
+                if (dialogResultUpdateExit == DialogResult.Yes)
+                {
+                    //Extract the embedded web updater and start it
+
+                    try
+                    {
+                        string WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+
+                        if (WebUpdaterPath.Contains("C:"))
+                        {
+                            try
+                            {
+                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                            }
+                            catch (Exception)
+                            {
+
+                                //Extract if not writable
+                                WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                            }
+
+                        }
+                        else
+                        {
+
+                            try
+                            {
+                                //Extract so that path does not cause issues
+                                WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                            }
+                            catch (Exception)
+                            {
+
+                                //If no write access, use your folder
+                                WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                            }
+
+                        }
+
+                        //Start external updater process
+                        string AssemblyPath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Ribbon.dll");
+                        bool DisableVerbRun = false;
+
+                        System.Diagnostics.ProcessStartInfo startInfo = new System.Diagnostics.ProcessStartInfo();
+                        startInfo.UseShellExecute = true;
+
+                        startInfo.FileName = WebUpdaterPath;
+                        
+                        if (!DisableVerbRun)
+                        {
+                            try
+                            {
+                                System.Diagnostics.Process.Start(startInfo);
+
+                            }
+                            catch (Exception)
+                            {
+
+                                startInfo.Verb = "";
+                                System.Diagnostics.Process.Start(startInfo);
+                            }
+                        }
+                    }
+                    catch (Exception)
+                    {
+
+                    }
+
+                }
+                else
+                {
+                    //Offer skipping this version
+                    DialogResult dialogResultSkip = System.Windows.Forms.MessageBox.Show("Would you like to skip this update?  You will not be reminded until a newer version is available.", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
+
+                    if (dialogResultSkip == DialogResult.Yes)
+                    {
+                        //Write to ini version being skipped
+                        FileRoutines.WriteorCreateValueAndIni(IniFilePath3ini, VersionYear + "UpdateVersionToSkip", versionString);
+                        System.Windows.Forms.MessageBox.Show("Skipped.  Use the Get Updates button at any time to manually update.  You can also download the latest .exe installer from www.zenvarexprojects.com to receive the latest features.", "RF Tools Update Skipped");
+
+                    }
+
+                }
+            }
+
+            return Result.Succeeded;
+
+        }
+
+        #region Ribbon
+
+        private void CreateGARRILORRibbon(UIControlledApplication application)
+        {
+            string HelpPath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "Help/ZenvarexToolsForRevit2019Help.htm");
+            ContextualHelp helpForAddin = new ContextualHelp(ContextualHelpType.Url, HelpPath);
+
+            if (application.ControlledApplication.VersionNumber != VersionYear)
+            {
+                System.Windows.Forms.MessageBox.Show("This version of Revit appears to be unsupported by this application.  Please contact the supplier if you feel you have received this in error.", "RFTools Version Exception");
+            }
+            else
+            {
+                //Garnetra Branding - Not Supported Currently
+                bool isGarnetraVersion = false;
+
+                //Remove documentation for Garnetra version
+                bool RemoveDocumentation;
+                RemoveDocumentation = false;
+
+                string personalSettingsPath = null;
+                personalSettingsPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+
+                string personalSettingsDirPath = null;
+                personalSettingsDirPath = personalSettingsPath + "\\RFTools Files\\";
+
+                //Create Revit User Settings Directory
+                try
+                {
+                    Directory.CreateDirectory(personalSettingsDirPath);
+
+                }
+                catch (Exception)
+                {
+
+                }
+
+
+                string settingsPath = personalSettingsDirPath + "RFSettings.ini";
+
+                //Check for Network ini will not run if used for own path
+                if (ReadValueFromIni("UseNetworkSettings", settingsPath).ToLower() == "true")
+                {
+                    settingsPath = ReadValueFromIni("NetworkSettingsFilePath", settingsPath);
+                }
+
+                //Get Name of Toolbar
+                string toolbarName = ReadValueFromIni("ToolBarName", settingsPath);
+                if (string.IsNullOrEmpty(toolbarName))
+                {
+                    toolbarName = "RF Tools";
+                }
+
+                //Get values of settings ini
+
+                bool ShowButton_ParameterTransformer;
+
+                if (ReadValueFromIni("ShowButton_ParameterTransformer", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ParameterTransformer = false;
+                }
+                else
+                {
+                    ShowButton_ParameterTransformer = true;
+                }
+
+                bool ShowButton_3DSections;
+
+                if (ReadValueFromIni("ShowButton_3DSections", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_3DSections = false;
+                }
+                else
+                {
+                    ShowButton_3DSections = true;
+                }
+
+                bool ShowButton_ParameterScheduler;
+
+                if (ReadValueFromIni("ShowButton_ParameterScheduler", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ParameterScheduler = false;
+                }
+                else
+                {
+                    ShowButton_ParameterScheduler = true;
+                }
+
+                bool ShowButton_ProjectSetup;
+                if (ReadValueFromIni("ShowButton_ProjectSetup", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ProjectSetup = false;
+                }
+                else
+                {
+                    ShowButton_ProjectSetup = true;
+                }
+
+                bool ShowButton_ParameterLinker;
+                if (ReadValueFromIni("ShowButton_ParameterLinker", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ParameterLinker = false;
+                }
+                else
+                {
+                    ShowButton_ParameterLinker = true;
+                }
+
+                bool ShowButton_DraftXL;
+                if (ReadValueFromIni("ShowButton_DraftXL", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_DraftXL = false;
+                }
+                else
+                {
+                    ShowButton_DraftXL = true;
+                }
+
+                bool ShowButton_ElementTag;
+                if (ReadValueFromIni("ShowButton_ElementTag", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ElementTag = false;
+                }
+                else
+                {
+                    ShowButton_ElementTag = true;
+                }
+
+                bool ShowButton_QuickClash;
+                if (ReadValueFromIni("ShowButton_QuickClash", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_QuickClash = false;
+                }
+                else
+                {
+                    ShowButton_QuickClash = true;
+                }
+
+                bool ShowButton_ProjectFolder;
+
+                if (ReadValueFromIni("ShowButton_ProjectFolder", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ProjectFolder = false;
+                }
+                else
+                {
+                    ShowButton_ProjectFolder = true;
+                }
+
+                bool ShowButton_ExportRVTNWC;
+                if (ReadValueFromIni("ShowButton_ExportRVTNWC", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ExportRVTNWC = false;
+                }
+                else
+                {
+                    ShowButton_ExportRVTNWC = true;
+                }
+
+                bool ShowButton_RayCastTools;
+                if (ReadValueFromIni("ShowButton_RayCastTools", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_RayCastTools = false;
+                }
+                else
+                {
+                    ShowButton_RayCastTools = true;
+                }
+
+                bool ShowButton_ZoomSelection;
+                if (ReadValueFromIni("ShowButton_ZoomSelection", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_ZoomSelection = false;
+                }
+                else
+                {
+                    ShowButton_ZoomSelection = true;
+                }
+
+                bool ShowButton_OpenCADLink;
+                if (ReadValueFromIni("ShowButton_OpenCADLink", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_OpenCADLink = false;
+                }
+                else
+                {
+                    ShowButton_OpenCADLink = true;
+                }
+
+                bool ShowButton_Circuiting;
+                if (ReadValueFromIni("ShowButton_Circuiting", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_Circuiting = false;
+                }
+                else
+                {
+                    ShowButton_Circuiting = true;
+                }
+
+                bool ShowButton_FreeMove;
+                if (ReadValueFromIni("ShowButton_FreeMove", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_FreeMove = false;
+                }
+                else
+                {
+                    ShowButton_FreeMove = true;
+                }
+
+                bool ShowButton_SpaceAndZoneTools;
+                if (ReadValueFromIni("ShowButton_SpaceAndZoneTools", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_SpaceAndZoneTools = false;
+                }
+                else
+                {
+                    ShowButton_SpaceAndZoneTools = true;
+                }
+
+                bool ShowButton_GetUpdates;
+                if (ReadValueFromIni("ShowButton_GetUpdates", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_GetUpdates = false;
+                }
+                else
+                {
+                    ShowButton_GetUpdates = true;
+                }
+
+                bool ShowButton_Licensing;
+                if (ReadValueFromIni("ShowButton_Licensing", settingsPath).ToLower() == "false")
+                {
+                    ShowButton_Licensing = false;
+                }
+                else
+                {
+                    ShowButton_Licensing = true;
+                }
+
+                string RibbonFilePath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Bridge.dll");
+
+                string PanelName;
+
+
+                if (isGarnetraVersion)
+                {
+                    PanelName = "GARNETRA";
+                }
+                else
+                {
+                    PanelName = toolbarName; //look up setting ini
+                    personalSettingsPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+
+                    string personalSettingsFilePathToUpdate = null;
+
+                    personalSettingsFilePathToUpdate = personalSettingsPath + "\\RFTools Files\\Updates\\" + @"2019" + "UpdatedLibraries\\" + "2019Bridge.dll";
+
+                    //Check if diff file is availabel
+                    if (File.Exists(personalSettingsFilePathToUpdate))
+                    {
+                        RibbonFilePath = personalSettingsFilePathToUpdate;
+                    }
+                    else if (File.Exists("C:\\RFTools\\" + "2019" + "UpdatedLibraries\\" + "2019Bridge.dll") == true)
+                    {
+                        personalSettingsFilePathToUpdate = "C:\\RFTools\\" + "2019" + "UpdatedLibraries\\" + "2019Bridge.dll";
+                        RibbonFilePath = personalSettingsFilePathToUpdate;
+                    }
+
+                }
+
+
+                application.CreateRibbonTab(PanelName);
+
+                string RFTSharedPanelName = "Shared Tools";
+
+                //Shared Tools
+                RibbonPanel RFTSharedPanel = null;
+
+                if (ShowButton_RayCastTools || ShowButton_ZoomSelection || ShowButton_OpenCADLink || ShowButton_ProjectFolder || ShowButton_DraftXL || ShowButton_ParameterLinker || ShowButton_ParameterScheduler || ShowButton_3DSections || ShowButton_ParameterTransformer || ShowButton_ElementTag || ShowButton_ProjectSetup || ShowButton_QuickClash || ShowButton_ExportRVTNWC)
+                {
+                    RFTSharedPanel = application.CreateRibbonPanel(PanelName, RFTSharedPanelName);
+                }
+
+                if (ShowButton_ParameterTransformer)
+                {
+                    PushButtonData data1a = new PushButtonData("ParameterTransformer", "Model Manager" + "\n" + "/Parameter Transformer", RibbonFilePath, "Revit.GARRILOR.Updateparametermodifier");
+                    PushButton pb11a = RFTSharedPanel.AddItem(data1a) as PushButton;
+                    pb11a.ToolTip = "Export and import data to/from Excel. Advanced filtering of elements based on parameter or property values.  Modify parameter data of multiple families and categories simultaneously.";
+                    pb11a.Image = LoadBitmap(Ribbon.Properties.Resources.ParameterTransformer16);
+                    pb11a.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ParameterTransformer32);
+
+                    string LongDescription = "";
+                    LongDescription = "Model Manager/Parameter Transformer Features:\n";
+                    LongDescription += "\n     •  Perform advanced filtering of elements by parameter or property values";
+                    LongDescription += "\n     •  Export element data to Excel for advanced manipulation, concatenation, and calculations";
+                    LongDescription += "\n     •  Import modified data from Excel into Revit elements";
+                    LongDescription += "\n     •  Search and export model data including parameters, locations, creator of elements, etc.";
+                    LongDescription += "\n     •  Modify parameters of multiple families and categories simultaneously and export to shared Excel schedule ";
+                    LongDescription += "\n     •  Automatically fill out parameter values with sequential numbering";
+                    LongDescription += "\n     •  Find and replace text in parameter values";
+                    LongDescription += "\n     •  Filter and select project settings like copying and pasting only selected view templates between projects";
+                    LongDescription += "\n     •  Edit Key Schedules using Excel";
+                    LongDescription += "\n     •  Create new shared parameters with associated data when importing from Excel";
+                    LongDescription += "\n     •  Query and export linked model data";
+                    LongDescription += "\n     •  Rename family types using Excel";
+                    LongDescription += "\n     •  Purge categories or filtered selection out of a model";
+                    LongDescription += "\n     •  Insert existing views onto existing sheets by specifying a sheet number in Excel";
+                    LongDescription += "\n     •  Control alignment and view visual styles of all viewports using Excel";
+
+
+
+                    pb11a.LongDescription = LongDescription;
+
+                    if (!RemoveDocumentation)
+                    {
+                        pb11a.SetContextualHelp(helpForAddin);
+                    }
+                }
+
+                if (ShowButton_3DSections)
+                {
+                    PulldownButtonData data3Dviews = new PulldownButtonData("3DViews", "3D Sections");
+                    data3Dviews.ToolTip = "Create custom 3D section boxes for coordination";
+                    data3Dviews.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    data3Dviews.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    if (!RemoveDocumentation)
+                    {
+                        data3Dviews.SetContextualHelp(helpForAddin);
+                    }
+                    PulldownButton pddl11Dviews = RFTSharedPanel.AddItem(data3Dviews) as PulldownButton;
+
+                    PushButton presetJwmads = pddl11Dviews.AddPushButton(new PushButtonData("3DBox", "Draw Box", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
+                    presetJwmads.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
+                    presetJwmads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    presetJwmads.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    if (!RemoveDocumentation)
+                    {
+                        presetJwmads.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton draw1View = pddl11Dviews.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
+                    draw1View.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
+                    draw1View.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    draw1View.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    if (!RemoveDocumentation)
+                    {
+                        draw1View.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton presetXwmads = pddl11Dviews.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
+                    presetXwmads.ToolTip = "Create a 3D Section Box around your selected items";
+                    presetXwmads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    presetXwmads.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    if (!RemoveDocumentation)
+                    {
+                        presetXwmads.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton presetAMads = pddl11Dviews.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
+                    presetAMads.ToolTip = "Create a new 3D View for the current level";
+                    presetAMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D32);
+                    presetAMads.Image = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D16);
+                    if (!RemoveDocumentation)
+                    {
+                        presetAMads.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton presetAMvMads = pddl11Dviews.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
+                    presetAMvMads.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
+                    presetAMvMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice32);
+                    presetAMvMads.Image = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice16);
+                    if (!RemoveDocumentation)
+                    {
+                        presetAMvMads.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton presetAMvvMads = pddl11Dviews.AddPushButton(new PushButtonData("3DLevels", "All Levels", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViews"));
+                    presetAMvvMads.ToolTip = "Create a new 3D View for each level in the project";
+                    presetAMvvMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LevelSlice32);
+                    presetAMvvMads.Image = LoadBitmap(Ribbon.Properties.Resources.LevelSlice16);
+                    if (!RemoveDocumentation)
+                    {
+                        presetAMvvMads.SetContextualHelp(helpForAddin);
+                    }
+
+                }
+
+                if (ShowButton_ParameterScheduler)
+                {
+                    PushButtonData data1b = new PushButtonData("ParamScheduler", "Parameter" + "\n" + "Scheduler", RibbonFilePath, "Revit.GARRILOR.UpdateFamilyParamScheduler");
+                    data1b.Image = LoadBitmap(Ribbon.Properties.Resources.ParameterScheduler16);
+                    data1b.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ParameterScheduler32);
+                    data1b.ToolTip = "Import, export, and transfer Shared Parameters between projects, families, and Shared Parameter Files.";
+                    if (!RemoveDocumentation)
+                    {
+                        data1b.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11b = RFTSharedPanel.AddItem(data1b) as PushButton;
+                }
+
+                if (ShowButton_ProjectSetup)
+                {
+                    PushButtonData data1d = new PushButtonData("ProjectSetup", "Project" + "\n" + "Setup", RibbonFilePath, "Revit.GARRILOR.UpdateCreateViewsAndSheets");
+                    data1d.ToolTip = "Automate project setup including sheets and views from templates or Excel list.";
+                    data1d.Image = LoadBitmap(Ribbon.Properties.Resources.ProjectSetup16);
+                    data1d.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ProjectSetup32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1d.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11d = RFTSharedPanel.AddItem(data1d) as PushButton;
+                }
+
+                if (ShowButton_ParameterLinker)
+                {
+                    PushButtonData data1e = new PushButtonData("ParameterLinker", "Parameter" + "\n" + "Linker", RibbonFilePath, "Revit.GARRILOR.UpdatePLinker");
+                    data1e.ToolTip = "Link parameter values and synchronize between elements including reading from those in linked models.  Link diagrams to floor plans, rooms to spaces, and more.";
+                    data1e.Image = LoadBitmap(Ribbon.Properties.Resources.Parameter_Linker16);
+                    data1e.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Parameter_Linker32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1e.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11e = RFTSharedPanel.AddItem(data1e) as PushButton;
+                }
+
+                if (ShowButton_DraftXL)
+                {
+                    PushButtonData data1f = new PushButtonData("DraftXL", "DraftXL", RibbonFilePath, "Revit.GARRILOR.UpdateDXL");
+                    data1f.ToolTip = "Convert Excel File to Revit Drafting View or CAD File";
+                    data1f.Image = LoadBitmap(Ribbon.Properties.Resources.DraftXL16);
+                    data1f.LargeImage = LoadBitmap(Ribbon.Properties.Resources.DraftXL32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1f.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11f = RFTSharedPanel.AddItem(data1f) as PushButton;
+                }
+
+                if (ShowButton_ElementTag)
+                {
+                    PushButtonData data1g = new PushButtonData("ElementTag", "Element" + "\n" + "Tagger", RibbonFilePath, "Revit.GARRILOR.UpdateElementTag");
+                    data1g.ToolTip = "Tag all elements in multiple views and define preset tags with preset offsets.";
+                    data1g.Image = LoadBitmap(Ribbon.Properties.Resources.ElementTagger16);
+                    data1g.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ElementTagger32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1g.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11g = RFTSharedPanel.AddItem(data1g) as PushButton;
+                }
+
+                if (ShowButton_QuickClash)
+                {
+                    PushButtonData data1h = new PushButtonData("QuickClash", "Display" + "\n" + "Clashes", RibbonFilePath, "Revit.GARRILOR.UpdateQuickClash");
+                    data1h.ToolTip = "Display clashes in sheets and views.  Generator a report of clashes in each sheet/view.";
+                    data1h.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Clash32);
+                    data1h.Image = LoadBitmap(Ribbon.Properties.Resources.Clash16);
+                    if (!RemoveDocumentation)
+                    {
+                        data1h.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11h = RFTSharedPanel.AddItem(data1h) as PushButton;
+                }
+
+                if (ShowButton_ProjectFolder)
+                {
+                    PushButtonData data1i = new PushButtonData("OpenProjectFolder", "Project" + "\n" + "Folder", RibbonFilePath, "Revit.GARRILOR.UpdateOpenProjectFolder");
+                    data1i.ToolTip = "Open Project Folder";
+                    data1i.Image = LoadBitmap(Ribbon.Properties.Resources.folder16);
+                    data1i.LargeImage = LoadBitmap(Ribbon.Properties.Resources.folder32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1i.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11i = RFTSharedPanel.AddItem(data1i) as PushButton;
+                }
+
+                if (ShowButton_ExportRVTNWC)
+                {
+                    PushButtonData data1j = new PushButtonData("ExportRVTNWC", "RVT/NWC" + "\n" + "Export", RibbonFilePath, "Revit.GARRILOR.UpdateModelExport");
+                    data1j.ToolTip = "Export model and/or links to a backup folder.  Works with BIM360 projects.";
+                    data1j.Image = LoadBitmap(Ribbon.Properties.Resources.RvtExport16);
+                    data1j.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RvtExport32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1j.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButton pb11j = RFTSharedPanel.AddItem(data1j) as PushButton;
+                }
+
+                if (ShowButton_RayCastTools || ShowButton_ZoomSelection || ShowButton_OpenCADLink)
+                {
+                    PulldownButtonData data1k = new PulldownButtonData("RayCastTools", "Ray Cast Tools");
+                    data1k.ToolTip = "Cast vector rays to find closest geometry for moving or hosting.";
+                    data1k.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceCreator16);
+                    data1k.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceCreator32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1k.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButtonData data1l = new PushButtonData("ZoomSelection", "Zoom Selection", RibbonFilePath, "Revit.GARRILOR.UpdateShowSelection");
+                    data1l.ToolTip = "Zoom to fit around current selected elements";
+                    data1l.Image = LoadBitmap(Ribbon.Properties.Resources.magnify16);
+                    data1l.LargeImage = LoadBitmap(Ribbon.Properties.Resources.magnify32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1l.SetContextualHelp(helpForAddin);
+                    }
+
+                    PulldownButtonData data1m = new PulldownButtonData("CADLinkTools", "CAD Link Tools");
+                    data1m.ToolTip = "Reload or Open a CAD Link for Editing.";
+                    data1m.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
+                    data1m.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
+                    if (!RemoveDocumentation)
+                    {
+                        data1m.SetContextualHelp(helpForAddin);
+                    }
+
+                    PulldownButton pb11k = null;
+                    PulldownButton pb11I = null;
+
+                    if (ShowButton_RayCastTools && ShowButton_ZoomSelection && ShowButton_OpenCADLink)
+                    {
+                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1l, data1m);
+                        pb11k = STIpc111[0] as PulldownButton;
+                        PushButton pb11l = STIpc111[1] as PushButton;
+                        pb11I = STIpc111[2] as PulldownButton;
+
+                    }
+                    else if (ShowButton_RayCastTools && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == false)
+                    {
+                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1l);
+                        pb11k = STIpc111[0] as PulldownButton;
+                        PushButton pb11l = STIpc111[1] as PushButton;
+                    }
+                    else if (ShowButton_RayCastTools && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == false)
+                    {
+                        pb11k = RFTSharedPanel.AddItem(data1k) as PulldownButton;
+                    }
+                    else if (ShowButton_RayCastTools == true && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == true)
+                    {
+                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1m);
+                        pb11k = STIpc111[0] as PulldownButton;
+                        pb11I = STIpc111[1] as PulldownButton;
+                    }
+                    else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == true)
+                    {
+                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1l, data1m);
+                        PushButton pb11l = STIpc111[0] as PushButton;
+                        pb11I = STIpc111[1] as PulldownButton;
+                    }
+                    else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == false)
+                    {
+                        PushButton pb11l = RFTSharedPanel.AddItem(data1l) as PushButton;
+                    }
+                    else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == true)
+                    {
+                        pb11I = RFTSharedPanel.AddItem(data1m) as PulldownButton;
+                    }
+
+
+                    //CAD Link Tool Section
+                    if (ShowButton_OpenCADLink)
+                    {
+                        PushButton presetHavads3 = pb11I.AddPushButton(new PushButtonData("OpenCADLink", "Open CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateOpenSelectedLink"));
+                        presetHavads3.ToolTip = "Open selected linked CAD file for editing.";
+                        presetHavads3.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
+                        presetHavads3.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
+                        if (!RemoveDocumentation)
+                        {
+                            presetHavads3.SetContextualHelp(helpForAddin);
+                        }
+
+                        PushButton preset1Havads3 = pb11I.AddPushButton(new PushButtonData("ReloadCADLink", "Reload CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateReloadCADLink"));
+                        preset1Havads3.ToolTip = "Reload selected CAD link.";
+                        preset1Havads3.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
+                        preset1Havads3.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
+                        if (!RemoveDocumentation)
+                        {
+                            preset1Havads3.SetContextualHelp(helpForAddin);
+                        }
+                    }
+
+                    //Ray Cast Tool Section
+                    if (ShowButton_RayCastTools)
+                    {
+                        // 1st Pushbutton  
+                        PushButton preset1Havads = pb11k.AddPushButton(new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveDown"));
+                        preset1Havads.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        preset1Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown32red);
+                        preset1Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown16red);
+                        if (!RemoveDocumentation)
+                        {
+                            preset1Havads.SetContextualHelp(helpForAddin);
+                        }
+
+                        PushButton preset4Havads = pb11k.AddPushButton(new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveUp"));
+                        preset4Havads.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        preset4Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp32red);
+                        preset4Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp16red);
+                        if (!RemoveDocumentation)
+                        {
+                            preset4Havads.SetContextualHelp(helpForAddin);
+                        }
+
+                        PushButton preset7Havads = pb11k.AddPushButton(new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall"));
+                        preset7Havads.ToolTip = "Move element to nearest wall.";
+                        preset7Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight32);
+                        preset7Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight16);
+                        if (!RemoveDocumentation)
+                        {
+                            preset7Havads.SetContextualHelp(helpForAddin);
+                        }
+
+                        PushButton presex1Havads = pb11k.AddPushButton(new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceCopyWindows"));
+                        presex1Havads.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
+                        presex1Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CopyWindows32);
+                        presex1Havads.Image = LoadBitmap(Ribbon.Properties.Resources.CopyWindows16);
+                        if (!RemoveDocumentation)
+                        {
+                            presex1Havads.SetContextualHelp(helpForAddin);
+                        }
+                    }
+
+                }
+
+
+                //RFT MEP Tools
+                string RFTMEPPanelName = "MEP Tools";
+
+                RibbonPanel RFTMEPPanel = null;
+
+                if (ShowButton_Circuiting || ShowButton_FreeMove || ShowButton_SpaceAndZoneTools)
+                {
+                    RFTMEPPanel = application.CreateRibbonPanel(PanelName, RFTMEPPanelName);
+
+                }
+
+                if (ShowButton_Circuiting || ShowButton_FreeMove || ShowButton_SpaceAndZoneTools)
+                {
+                    PulldownButtonData data1a2 = new PulldownButtonData("Circuiting", "Circuiting");
+                    data1a2.ToolTip = "Circuiting Tools";
+                    data1a2.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
+                    data1a2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
+
+                    if (!RemoveDocumentation)
+                    {
+                        data1a2.SetContextualHelp(helpForAddin);
+                    }
+
+                    PushButtonData data1c2 = new PushButtonData("FreeMove", "Free Move", RibbonFilePath, "Revit.GARRILOR.UpdateFreeMove");
+                    data1c2.ToolTip = "Move elements freely without losing circuit information.  NOTE: Certain constraints set within the family editor may prevent some types of elements from being moved away from their host.";
+                    data1c2.Image = LoadBitmap(Ribbon.Properties.Resources.move16);
+                    data1c2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.move32);
+
+                    if (!RemoveDocumentation)
+                    {
+                        data1c2.SetContextualHelp(helpForAddin);
+                    }
+
+                    //New Space and Zone Tools Button
+                    PushButtonData data1d2 = new PushButtonData("SpaceAndZoneTools", "Space And Zone Tools", RibbonFilePath, "Revit.GARRILOR.UpdateSpaceAndZoneTools");
+                    data1d2.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                    data1d2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                    data1d2.ToolTip = "Tools for creating and naming spaces and zones.";
+                    if (!RemoveDocumentation)
+                    {
+                        data1d2.SetContextualHelp(helpForAddin);
+                    }
+
+                    PulldownButton pb112 = null;
+
+                    if (ShowButton_Circuiting && ShowButton_FreeMove && ShowButton_SpaceAndZoneTools)
+                    {
+                        IList<RibbonItem> stack1 = RFTMEPPanel.AddStackedItems(data1a2, data1c2, data1d2);
+                        pb112 = stack1[0] as PulldownButton;
+                    }
+                    else if (ShowButton_Circuiting && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == false)
+                    {
+                        IList<RibbonItem> STIpc112 = RFTMEPPanel.AddStackedItems(data1a2, data1c2);
+                        pb112 = STIpc112[0] as PulldownButton;
+                    }
+                    else if (ShowButton_Circuiting && ShowButton_FreeMove == false && ShowButton_SpaceAndZoneTools == false)
+                    {
+                        pb112 = RFTMEPPanel.AddItem(data1a2) as PulldownButton;
+                    }
+                    else if (ShowButton_Circuiting == true && ShowButton_FreeMove == false && ShowButton_SpaceAndZoneTools == true)
+                    {
+                        IList<RibbonItem> stack1p4 = RFTMEPPanel.AddStackedItems(data1a2, data1d2);
+                        pb112 = stack1p4[0] as PulldownButton;
+                    }
+                    else if (ShowButton_Circuiting == false && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == true)
+                    {
+                        IList<RibbonItem> stack1p5 = RFTMEPPanel.AddStackedItems(data1c2, data1d2);
+                    }
+                    else if (ShowButton_Circuiting == false && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == false)
+                    {
+                        PushButton pb11c = RFTMEPPanel.AddItem(data1c2) as PushButton;
+                    }
+                    else if (ShowButton_Circuiting == false && ShowButton_FreeMove == false && ShowButton_SpaceAndZoneTools == true)
+                    {
+                        PushButton pb11d2 = RFTMEPPanel.AddItem(data1d2) as PushButton;
+                    }
+
+                    if (ShowButton_Circuiting)
+                    {
+                        //Remove from Circuit
+                        PushButton presetHavads5 = pb112.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", RibbonFilePath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
+                        presetHavads5.ToolTip = "Remove selected elements from circuits";
+                        presetHavads5.Image = LoadBitmap(Ribbon.Properties.Resources.Disconnect16);
+                        presetHavads5.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Disconnect32);
+                        if (!RemoveDocumentation)
+                        {
+                            presetHavads5.SetContextualHelp(helpForAddin);
+                        }
+
+
+                        //Merge Circuits
+                        PushButton presetHavads2 = pb112.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", RibbonFilePath, "Revit.GARRILOR.UpdateMergeCkts"));
+                        presetHavads2.ToolTip = "Merge selected circuits or move all circuits to a new panel";
+                        presetHavads2.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
+                        presetHavads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
+                        if (!RemoveDocumentation)
+                        {
+                            presetHavads2.SetContextualHelp(helpForAddin);
+                        }
+
+
+                        PushButton presetAHavads2 = pb112.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", RibbonFilePath, "Revit.GARRILOR.UpdateCktNameAndRating"));
+                        presetAHavads2.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
+                        presetAHavads2.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                        presetAHavads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                        if (!RemoveDocumentation)
+                        {
+                            presetAHavads2.SetContextualHelp(helpForAddin);
+                        }
+                        PushButton preset2Havads2 = pb112.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", RibbonFilePath, "Revit.GARRILOR.UpdateHomeRunCreator"));
+                        preset2Havads2.ToolTip = "Create a home run for each circuit in the view.";
+                        preset2Havads2.Image = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate16);
+                        preset2Havads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate32);
+                        if (!RemoveDocumentation)
+                        {
+                            preset2Havads2.SetContextualHelp(helpForAddin);
+                        }
+
+                    }
+
+                }
+
+
+
+                //Settings
+
+                if (!RemoveDocumentation)
+                {
+                    string UpdateSettingsTittle = "Settings";
+
+                    RibbonPanel updatesettingsPanel = application.CreateRibbonPanel(PanelName, UpdateSettingsTittle);
+
+                    if (ShowButton_GetUpdates)
+                    {
+                        ButtonData data = new PushButtonData("Updates", "Get Updates", typeof(GARRILORRibbon).Assembly.Location, "Revit.GARRILOR.ManualUpdatesCheck");
+                        PushButton pb = updatesettingsPanel.AddItem(data) as PushButton;
+                        pb.ToolTip = "Check for updates.";
+                        pb.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RF_Download32);
+                        pb.Image = LoadBitmap(Ribbon.Properties.Resources.RF_Download16);
+                        pb.SetContextualHelp(helpForAddin);
+                    }
+
+                    ButtonData data34 = new PushButtonData("Customize", "Customize" + "\n" + "Toolbar", RibbonFilePath, "Revit.GARRILOR.ConfigureToolbar");
+                    PushButton roll34 = updatesettingsPanel.AddItem(data34) as PushButton;
+                    roll34.ToolTip = "Show/Hide Tools and Buttons.";
+                    roll34.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Survey32);
+                    roll34.Image = LoadBitmap(Ribbon.Properties.Resources.Survey16);
+                    roll34.SetContextualHelp(helpForAddin);
+
+                    //Licensing
+
+                    if (ShowButton_Licensing)
+                    {
+                        ButtonData data34LI = new PushButtonData("License", "Licensing/" + "\n" + "Activation", RibbonFilePath, "Revit.GARRILOR.UpdateLicenseInfo");
+                        PushButton roll34LI = updatesettingsPanel.AddItem(data34LI) as PushButton;
+                        roll34LI.ToolTip = "View or activate your license information.";
+                        roll34LI.LargeImage = LoadBitmap(Ribbon.Properties.Resources.key32);
+                        roll34LI.Image = LoadBitmap(Ribbon.Properties.Resources.key16);
+                        roll34LI.SetContextualHelp(helpForAddin);
+                    }
+
+                    //Documentation
+
+                    ButtonData data1b34 = new PushButtonData("Documentation", "Documentation", typeof(GARRILORRibbon).Assembly.Location, "Revit.GARRILOR.DocumentationOpen");
+                    PushButton roll1b34 = updatesettingsPanel.AddItem(data1b34) as PushButton;
+                    roll1b34.ToolTip = "Show/Hide Tools and Buttons.";
+                    roll1b34.LargeImage = LoadBitmap(Ribbon.Properties.Resources.book32);
+                    roll1b34.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                    roll1b34.SetContextualHelp(helpForAddin);
+
+                    //Only for testing
+                    if (Environment.UserDomainName.ToUpper().Equals("TT") && Environment.UserName.ToLower() == "test.user")
+                    {
+                        ButtonData data34T = new PushButtonData("TestButton", "Test" + "\n" + "Button", RibbonFilePath, "Revit.GARRILOR.UpdateOtherTool2");
+                        PushButton roll34T = updatesettingsPanel.AddItem(data34T) as PushButton;
+                        roll34T.ToolTip = "Caution: Only press if you know what you are doing.";
+                        roll34T.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                        roll34T.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                        roll34T.SetContextualHelp(helpForAddin);
+                    }
+                }
+            }
+        }
+
+        #endregion Ribbon
+
+        //Image Loader from Icons
+        private BitmapSource LoadBitmap(System.Drawing.Bitmap source)
+        {
+            return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
+                source.GetHbitmap(), IntPtr.Zero,
+                System.Windows.Int32Rect.Empty,
+                BitmapSizeOptions.FromEmptyOptions());
+        }
+
+        public void CheckRibbonUpdates()
+        {
+            DateTime RevitViewsExportutilitiesFileLastWriteTime = new DateTime();
+            DateTime RevitViewsExportutilitiesServerFileLastWriteTime = new DateTime();
+
+            string RibbonLocalFile = null;
+            string RibbonServerFile = null;
+
+            //Installed bundle folder
+            string UserAppDataPath2 = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+            string RibbonCSPathExportutilities = UserAppDataPath2 + "\\Autodesk\\Revit\\Addins\\" + VersionYear + "\\ZenvarexToolsForRevit" + VersionYear + ".bundle\\";
+
+            //Local update launcher
+            string RibbonFilePathExportutilities = null;
+            RibbonFilePathExportutilities = RibbonCSPathExportutilities + "Contents\\UpdateUI" + VersionYear + ".exe";
+
+            //Network update launcher
+            string RevitUpdateExportUtilitiesPath = null;
+            RevitUpdateExportUtilitiesPath = "";
+
+            string FileViewsToUse = null;
+
+            if (Environment.UserDomainName.ToUpper() == "GLUMACSH")
+            {
+                FileViewsToUse = @"\\fileserver-sh.example\Data\GARNETRA RESOURCE\STANDARDS\Revit\Tools\AddIns\_Installer\RFToolsShanghai.ini";
+            }
+            else
+            {
+                FileViewsToUse = @"\\fileserver.example\Revit\Tools\AddIns\_Installer\RFTools.ini";
+            }
+
+            if (File.Exists(FileViewsToUse))
+            {
+                //Try copy file - to prevent old reads
+                try
+                {
+                    File.Copy(FileViewsToUse, @"C:\Revit\Common\RFTools.ini", true);
+                }
+                catch
+                {
+
+                }
+
+                //Read in the file - to find correct path
+                FileStream shanghaiVersionLocal = new FileStream(FileViewsToUse, FileMode.Open, FileAccess.Read);
+                StreamReader getFileLocations = new StreamReader(shanghaiVersionLocal);
+                string line;
+                string refPath = "";
+                while ((line = getFileLocations.ReadLine()) != null)
+                {
+                    int colorKeyLoc = line.IndexOf("[2019AddinsNetworkPath]=");
+                    if (colorKeyLoc != -1)
+                    {
+                        refPath = line.Substring(24);
+                        RevitUpdateExportUtilitiesPath = refPath + "UpdateUI" + VersionYear + ".exe";
+                    }
+                }
+                getFileLocations.Close();
+
+                //Copy the update launcher if it is missing or older than the network one
+                if (File.Exists(RibbonFilePathExportutilities) && File.Exists(RevitUpdateExportUtilitiesPath))
+                {
+                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonFilePathExportutilities);
+                    RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RevitUpdateExportUtilitiesPath);
+
+                    int valueEXU = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
+                    switch (valueEXU)
+                    {
+                        case -1:
+                            //Old
+                            File.Copy(RevitUpdateExportUtilitiesPath, RibbonFilePathExportutilities, true);
+
+                            break;
+                        case 1:
+                            //No update
+                            break;
+                        case 0:
+                            //Same
+                            break;
+                        default:
+                            break;
+                    }
+                }
+                else
+                {
+                    if (File.Exists(RevitUpdateExportUtilitiesPath))
+                    {
+                        File.Copy(RevitUpdateExportUtilitiesPath, RibbonFilePathExportutilities, true);
+                    }
+                }
+
+                //Start the update launcher if a newer file is found on the network
+                if (File.Exists(RibbonFilePathExportutilities))
+                {
+                    RibbonLocalFile = RibbonCSPathExportutilities + "Contents\\" + "2019Ribbon.dll";
+                    RibbonServerFile = refPath + "2019Ribbon.dll";
+
+                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
+
+                    if (File.Exists(RibbonServerFile))
+                    {
+                        RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
+
+                        int valueRibbon = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
+                        switch (valueRibbon)
+                        {
+                            case -1:
+                                //Old
+                                System.Diagnostics.Process RFupdatecheckerProc = new System.Diagnostics.Process();
+                                RFupdatecheckerProc.StartInfo.FileName = RibbonFilePathExportutilities;
+                                RFupdatecheckerProc.Start();
+
+                                return;
+                            case 1:
+                                //No update
+
+                                break;
+                            case 0:
+                                //Same
+                                break;
+                            default:
+                                break;
+                        }
+                    }
+
+                    RibbonLocalFile = RibbonCSPathExportutilities + "Contents\\" + "2019Bridge.dll";
+                    RibbonServerFile = refPath + "2019Bridge.dll";
+
+                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
+
+                    if (File.Exists(RibbonServerFile))
+                    {
+                        RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
+
+                        int valueRibbon = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
+                        switch (valueRibbon)
+                        {
+                            case -1:
+                                //Old
+                                System.Diagnostics.Process RFupdatecheckerProc = new System.Diagnostics.Process();
+                                RFupdatecheckerProc.StartInfo.FileName = RibbonFilePathExportutilities;
+                                RFupdatecheckerProc.Start();
+
+                                break;
+                            case 1:
+                                //No update
+                                break;
+                            case 0:
+                                //Same
+                                break;
+                            default:
+                                break;
+                        }
+                    }
+                }
+            }
+            else
+            {
+                //If path does not exist and in offline mode - create file to get update path
+                string C3Dpath = null;
+                C3Dpath = "C:\\Revit\\Common\\FilePaths.ini";
+
+                if (File.Exists(C3Dpath))
+                {
+                    File.WriteAllText(FileViewsToUse, Ribbon.Properties.Resources.RFTools);
+                }
+            }
+        }
+
+        public static string ExtractFilename(string filepath)
+        {
+            if (filepath.Trim().EndsWith(@"\")) { return string.Empty; }
+
+            int n = filepath.LastIndexOf('\\');
+            if (n == -1)
+            {
+                string path = Environment.CurrentDirectory + Path.DirectorySeparatorChar + filepath;
+                if (File.Exists(path)) { return filepath; }
+                else { return string.Empty; }
+            }
+            else
+            {
+                if (File.Exists(filepath)) { return filepath.Substring(n + 1); }
+                else { return string.Empty; }
+            }
+        }
+
+        #region ReadValueFromIni
+
+        public static string ReadValueFromIni(string ParameterName, string INIPathToRead)
+        {
+            string ValueToReturn = null;
+            ValueToReturn = "";
+
+            if (!string.IsNullOrEmpty(FileSystem.Dir(INIPathToRead, FileAttribute.Normal)))
+            {
+                Array allLines = null;
+                List<string> MaterialTags = new List<string>();
+
+                allLines = File.ReadAllLines(INIPathToRead);
+                //Create List
+                IEnumerable<string> allLines2 = allLines as IEnumerable<string>;
+                MaterialTags.AddRange(allLines2);
+
+                Array.Clear(allLines, 0, allLines.Length);
+
+                //Look for path
+                int i;
+                for (i = 0; i <= MaterialTags.Count - 1; i++)
+                {
+                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Binary) > 0)
+                    {
+                        ValueToReturn = Strings.Mid(MaterialTags[i], Strings.Len(ParameterName) + 4);
+                        break;
+                    }
+                }
+            }
+
+            return ValueToReturn;
+        }
+
+        public static bool WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
+        {
+
+            Array allLines = null;
+            List<string> MaterialTags = new List<string>();
+
+            if (File.Exists(IniFilePath))
+            {
+                allLines = File.ReadAllLines(IniFilePath);
+
+                //Create List
+                MaterialTags.AddRange(allLines as IEnumerable<string>);
+
+                Array.Clear(allLines, 0, allLines.Length);
+
+                int i;
+                int valueIndex;
+                valueIndex = -1;
+
+                int NAV;
+                NAV = 0;
+
+                for (i = 0; i <= MaterialTags.Count - 1; i++)
+                {
+                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Text) > 0)
+                    {
+                        valueIndex = i;
+                        break;
+                    }
+                }
+
+                //Add if not existing
+                if (valueIndex == -1)
+                {
+                    MaterialTags.Insert(MaterialTags.Count, "[" + ParameterName + "]=" + ValueToWrite);
+                }
+                else
+                {
+                    MaterialTags[valueIndex] = "[" + ParameterName + "]=" + ValueToWrite;
+                }
+
+                allLines = MaterialTags.ToArray();
+
+                //Write contents
+                IEnumerable<string> allLines2 = null;
+                allLines2 = allLines as IEnumerable<string>;
+                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+
+                return true;
+            }
+            else
+            {
+                //Add in tag
+                MaterialTags.Add("[" + ParameterName + "]=" + ValueToWrite);
+
+                allLines = MaterialTags.ToArray();
+
+                //Write contents
+                IEnumerable<string> allLines2 = null;
+                allLines2 = allLines as IEnumerable<string>;
+                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+
+                return true;
+            }
+        }
+
+        #endregion ReadValueFromIni
+    }
+
+
+
+}
