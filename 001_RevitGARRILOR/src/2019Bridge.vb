@@ -499,3 +499,48 @@ Public Class UpdateRaytraceMoveUp : Implements IExternalCommand
 
     End Function
 End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.NoCommandData)>
+Public Class UpdateOpenProjectFolder : Implements IExternalCommand
+    Public Function Execute(ByVal revit As Autodesk.Revit.UI.ExternalCommandData,
+        ByRef message As String, ByVal elements As Autodesk.Revit.DB.ElementSet) As _
+        Autodesk.Revit.UI.Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+        Dim Inquiry As Integer = GetInquiry()
+
+        If Inquiry = 3 Then
+            Exit Function
+        End If
+
+        Dim VBclassName As String = "Revit.GARRILOR.OpenProjectFolder"
+        Dim dllLocation As String = GetType(UpdateOpenProjectFolder).Assembly.Location.Replace("2019Bridge.dll", "2019AddIns.dll")
+        Dim dllLoc As String
+        Dim comR As New CommonRoutines
+        dllLoc = comR.GetNetworkPathForDll("2019AddIns.dll")
+        GetFileUpdates(dllLocation, dllLoc)
+
+        Dim Assembly As System.Reflection.Assembly = Assembly.LoadFrom(dllLocation)
+        Dim instance As Object = Assembly.CreateInstance(VBclassName)
+        Dim aArgs(2) As Object
+        aArgs(0) = revit
+        aArgs(1) = message
+        aArgs(2) = elements
+        Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+
+        Return ret
+
+    End Function
+End Class
+
+''' <summary>
+''' Licensing/Activation button: shows the licence information. It checks no licence itself.
+''' </summary>
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.NoCommandData)>
+Public Class UpdateLicenseInfo : Implements IExternalCommand
+    Public Function Execute(ByVal revit As Autodesk.Revit.UI.ExternalCommandData,
+        ByRef message As String, ByVal elements As Autodesk.Revit.DB.ElementSet) As _
+        Autodesk.Revit.UI.Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+        Dim liform As New LicenseInfoForm
+        liform.ShowDialog()
+        Return Result.Succeeded
+    End Function
+End Class

@@ -9,6 +9,16 @@ Partial Public Class ElementTagger
     Dim MyUIDoc As Autodesk.Revit.UI.UIDocument
     Dim MyDoc As Autodesk.Revit.DB.Document
     ''' <summary>
+    ''' The command data the form was opened with, the user's Documents folder, its RFTools Files
+    ''' folder (with a trailing backslash) and the preset file in use; HasCancelled is set by Cancel
+    ''' and polled while tags are applied.
+    ''' </summary>
+    Dim revit As Autodesk.Revit.UI.ExternalCommandData
+    Dim MyDocsPath As String
+    Dim RFToolsFilesPath As String
+    Dim MyTemplatesFilePath As String
+    Dim HasCancelled As Boolean
+    ''' <summary>
     ''' StartedCustomEdit returns early until Load sets this to True at its very end, so control
     ''' events fired while Load fills the lists don't mark the dialog as customised.
     ''' </summary>
@@ -18,8 +28,8 @@ Partial Public Class ElementTagger
     ''' one entry per TagPreset line, so several entries can share one name. Both lists are cleared,
     ''' not created, when the file is read, so they must already exist before Load.
     ''' </summary>
-    Dim ListOfPresetNames As List(Of String)
-    Dim AllTagCreationProperties As List(Of TagCreationProperty)
+    Dim ListOfPresetNames As New List(Of String)
+    Dim AllTagCreationProperties As New List(Of TagCreationProperty)
     ''' <summary>
     ''' Filled in Load with every element in the link category of the host document, and scanned
     ''' later by GetLinkTransform, so that lookup only finds links after Load has run.

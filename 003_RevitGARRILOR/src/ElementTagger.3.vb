@@ -16,7 +16,7 @@ Partial Public Class ElementTagger
     ''' Persists between calls; an element in this list skips every later deletion block,
     ''' including elements added only because no tags were found on them.
     ''' </summary>
-    Private ListOfPurgedElements As List(Of Element)
+    Private ListOfPurgedElements As New List(Of Element)
 
 #Disable Warning BC41999
 #Region "Form Events"

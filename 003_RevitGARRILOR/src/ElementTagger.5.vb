@@ -613,27 +613,6 @@ Partial Public Class ElementTagger
         End If
     End Sub
 
-    Private Sub LinkLabelTagLightFixture_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
-        ' This form is closed before the MultiTag command runs with the "LightTypeSwitch" argument
-        ' and an empty element set.
-        Me.Close()
-        Dim MT As New MultiTag
-        MT.Execute(revit, "LightTypeSwitch", New ElementSet())
-    End Sub
-
-    Private Sub LinkLabelElecFixtTagger_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
-        ' This form is closed before the circuit tag dialog opens. Any exception from that dialog
-        ' is swallowed.
-        Me.Close()
-        Dim CTP As New CircuitTagPlacer(revit)
-        Try
-            CTP.ShowDialog()
-        Catch ex As Exception
-            'do nothing
-        End Try
-
-    End Sub
-
     Private Sub CheckedListBoxTags_MouseClick(sender As Object, e As MouseEventArgs) Handles CheckedListBoxTags.MouseClick
     End Sub
     ''' <summary>

@@ -1,0 +1,23 @@
+''' <summary>
+''' The settings writer the VB parts share (also compiled into 2019Bridge.dll), the same as
+''' WriteorCreateValueAndIni in the C# parts.
+''' </summary>
+Partial Module FileRoutines
+
+    ''' <summary>
+    ''' Sets the line "[ParameterName]=ValueToWrite": the first line holding that key is replaced, else
+    ''' the line is appended, and a missing file is created with it. The file is written in UTF-16.
+    ''' </summary>
+    Public Sub WriteorCreateValueAndIni(ByVal IniFilePath As String, ByVal ParameterName As String, ByVal ValueToWrite As String)
+        Dim Lines As New List(Of String)
+        If System.IO.File.Exists(IniFilePath) Then Lines.AddRange(System.IO.File.ReadAllLines(IniFilePath))
+        Dim Found As Integer = Lines.FindIndex(Function(LineString) LineString.Contains("[" & ParameterName & "]="))
+        If Found = -1 Then
+            Lines.Add("[" & ParameterName & "]=" & ValueToWrite)
+        Else
+            Lines(Found) = "[" & ParameterName & "]=" & ValueToWrite
+        End If
+        System.IO.File.WriteAllLines(IniFilePath, Lines, System.Text.Encoding.Unicode)
+    End Sub
+
+End Module

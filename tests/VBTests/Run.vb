@@ -1,0 +1,44 @@
+Imports Autodesk.Revit.DB
+Imports RevitHost
+
+''' <summary>The places the tests use: the built parts in out/, the data, and a fresh model copy.</summary>
+Public Module Run
+
+    Public ReadOnly Property Bin As String
+        Get
+            Return Path.GetDirectoryName(GetType(Run).Assembly.Location) & "/"
+        End Get
+    End Property
+
+    Public ReadOnly Property Data As String
+        Get
+            Return Path.GetFullPath(Bin & "../tests/data") & "/"
+        End Get
+    End Property
+
+    ''' <summary>The test user's Documents folder (HOME), as the parts see it.</summary>
+    Public ReadOnly Property Documents As String
+        Get
+            Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        End Get
+    End Property
+
+    ''' <summary>Copies the named models of tests/data into a new folder and returns it.</summary>
+    Public Function Fresh(ParamArray models() As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "rf-" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(dir)
+        For Each m In models
+            Directory.CreateDirectory(Path.GetDirectoryName(dir & m))
+            File.Copy(Data & m, dir & m)
+        Next
+        Return dir
+    End Function
+
+    ''' <summary>A host as Revit starts it, with the model open and active.</summary>
+    Public Function Open(ByVal model As String) As Host
+        Dim h As New Host With {.Out = New StringWriter()}
+        h.Open(model)
+        Return h
+    End Function
+
+End Module

@@ -1,0 +1,75 @@
+''' <summary>
+''' Answers the program's windows the way a user would. A WinForms timer on the test's own thread
+''' looks at the open forms; the first step still waiting acts on the form it is meant for and
+''' returns True, and the next step waits for its form. Each action is posted to the form, so a
+''' click that opens another modal window leaves the timer free to answer that one too.
+''' </summary>
+Public Class Ui
+    Implements IDisposable
+
+    Private ReadOnly Steps As New Queue(Of Func(Of Form, Boolean))
+    Private WithEvents Clock As New Timer With {.Interval = 40}
+    ''' <summary>Title and texts of every form a step acted on, in order.</summary>
+    Public ReadOnly Seen As New List(Of String)
+
+    Public Sub New()
+        Clock.Start()
+    End Sub
+
+    Public Sub Add(ByVal StepToAdd As Func(Of Form, Boolean))
+        Steps.Enqueue(StepToAdd)
+    End Sub
+
+    Public ReadOnly Property Pending As Integer
+        Get
+            Return Steps.Count
+        End Get
+    End Property
+
+    Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+        If Steps.Count = 0 Then Exit Sub
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not f.Visible Then Continue For
+            If Steps.Peek()(f) Then
+                Steps.Dequeue()
+                Exit Sub
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Every text shown on the form and its controls, one per line.</summary>
+    Public Shared Function Texts(ByVal f As Control) As String
+        Dim all As New List(Of String) From {f.Text}
+        For Each c As Control In f.Controls
+            all.Add(Texts(c))
+        Next
+        Return String.Join(vbLf, all.Where(Function(s) s <> ""))
+    End Function
+
+    Public Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        For Each c As Control In parent.Controls
+            If TypeOf c Is T AndAlso (c.Name = name OrElse c.Text = name) Then Return CType(c, T)
+            Dim inner As T = Find(Of T)(c, name)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>A step: on the form titled so, note its texts, do the action, then press the button.</summary>
+    Public Function Press(ByVal title As String, ByVal button As String, Optional ByVal action As Action(Of Form) = Nothing) As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   If f.Text <> title Then Return False
+                   Seen.Add(Texts(f))
+                   f.BeginInvoke(New Action(Sub()
+                                                If action IsNot Nothing Then action(f)
+                                                If button <> "" Then Find(Of Button)(f, button).PerformClick()
+                                            End Sub))
+                   Return True
+               End Function
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Clock.Dispose()
+    End Sub
+
+End Class
