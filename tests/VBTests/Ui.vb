@@ -40,6 +40,9 @@ Public Class Ui
     ''' <summary>Every text shown on the form and its controls, one per line.</summary>
     Public Shared Function Texts(ByVal f As Control) As String
         Dim all As New List(Of String) From {f.Text}
+        ' Mono's message box draws its message itself.
+        Dim message As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If message IsNot Nothing Then all.Add(CStr(message.GetValue(f)))
         For Each c As Control In f.Controls
             all.Add(Texts(c))
         Next
