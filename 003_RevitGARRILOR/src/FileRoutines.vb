@@ -9,7 +9,7 @@ Partial Module FileRoutines
     ''' missing.
     ''' </summary>
     Public Function ReadValueFromIni(ByVal ParameterName As String, ByVal IniPath As String) As String
-        If Not System.IO.File.Exists(IniPath) Then Return ""
+        If Dir(IniPath) = "" Then Return ""
         For Each LineString As String In System.IO.File.ReadAllLines(IniPath)
             If LineString.Contains("[" & ParameterName & "]=") Then Return Mid(LineString, Len(ParameterName) + 4)
         Next

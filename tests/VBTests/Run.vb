@@ -34,6 +34,21 @@ Public Module Run
         Return dir
     End Function
 
+    ''' <summary>
+    ''' Runs RevitHost.exe in the working folder (prepared by stubs/run-folder.sh) and returns all it and
+    ''' the programs it starts printed.
+    ''' </summary>
+    Public Function RunHost(ParamArray args() As String) As String
+        If Not Directory.Exists("network") Then Process.Start("bash", """" & Bin & "../stubs/run-folder.sh"" .").WaitForExit()
+        Dim info As New ProcessStartInfo("mono", """" & Bin & "RevitHost.exe"" " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output
+        End Using
+    End Function
+
     ''' <summary>A host as Revit starts it, with the model open and active.</summary>
     Public Function Open(ByVal model As String) As Host
         Dim h As New Host With {.Out = New StringWriter()}
