@@ -135,7 +135,7 @@ Class MainWindow
         ProgressMessage = "Waiting..."
 
         Dim MyPersonalFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-        Dim TempUpdateDir As String = MyPersonalFolder & "\BradeRia Files\Updates\"
+        Dim TempUpdateDir As String = MyPersonalFolder & "\RFTools Files\Updates\"
         My.Computer.FileSystem.CreateDirectory(TempUpdateDir)
         Dim LocalUpdateIni As String = TempUpdateDir & "Updates" & VersionYear & ".ini"
         If IO.File.Exists(LocalUpdateIni) Then
@@ -222,7 +222,7 @@ tryFilesAgain:
                 End If
 
                 If Not PerformWindowsUpdate Then
-                    If IO.File.Exists(MyPersonalFolder & "\BradeRia Files\Updates\2019UpdatedLibraries\" & VersionYear & "Bridge.dll") Or IO.File.Exists("C:\BradeRia\2019UpdatedLibraries\" & VersionYear & "Bridge.dll") Then
+                    If IO.File.Exists(MyPersonalFolder & "\RFTools Files\Updates\2019UpdatedLibraries\" & VersionYear & "Bridge.dll") Or IO.File.Exists("C:\RFTools\2019UpdatedLibraries\" & VersionYear & "Bridge.dll") Then
                         PerformWindowsUpdate = True
                         GoTo tryFilesAgain
                     End If
@@ -288,7 +288,7 @@ tryFilesAgain:
                 Try
                     My.Computer.FileSystem.CreateDirectory(InstallFolder)
                     If PerformWindowsUpdate Then
-                        My.Computer.FileSystem.CreateDirectory(MyPersonalFolder & "\BradeRia Files\Updates\2019UpdatedLibraries\")
+                        My.Computer.FileSystem.CreateDirectory(MyPersonalFolder & "\RFTools Files\Updates\2019UpdatedLibraries\")
                     End If
                 Catch ex As Exception
 
@@ -300,8 +300,8 @@ tryFilesAgain:
                         LabelMessage = "Updating File " & CurrentFile & " of " & FilesToUpdate.Length
                         Me.Dispatcher.BeginInvoke(New Action(AddressOf UpdateUI))
                         Dim DestinationFile As String = InstallFolder & aFile
-                        If (PerformWindowsUpdate Or IO.File.Exists(MyPersonalFolder & "\BradeRia Files\Updates\2019UpdatedLibraries\" & aFile)) AndAlso Not aFile.Contains("2019Ribbon") Then
-                            DestinationFile = MyPersonalFolder & "\BradeRia Files\Updates\2019UpdatedLibraries\" & aFile
+                        If (PerformWindowsUpdate Or IO.File.Exists(MyPersonalFolder & "\RFTools Files\Updates\2019UpdatedLibraries\" & aFile)) AndAlso Not aFile.Contains("2019Ribbon") Then
+                            DestinationFile = MyPersonalFolder & "\RFTools Files\Updates\2019UpdatedLibraries\" & aFile
                         End If
                         If IO.File.Exists(DestinationFile) Or PerformWindowsUpdate Then
                             Dim TestFileFailed As Boolean = False
@@ -324,7 +324,7 @@ tryFilesAgain:
                             If TestFileFailed Then
                                 LabelMessage = "Waiting for user to close Revit before continuing..."
                                 Me.Dispatcher.BeginInvoke(New Action(AddressOf UpdateUI))
-                                Threading.Thread.Sleep(3000)
+                                System.Threading.Thread.Sleep(3000)
                                 Continue While
                             End If
 

@@ -1,8 +1,21 @@
 ''' <summary>
-''' The settings writer the VB parts share (also compiled into 2019Bridge.dll), the same as
-''' WriteorCreateValueAndIni in the C# parts.
+''' The "[Key]=Value" settings reader and writer the VB parts share (this file is also compiled into
+''' 2019Bridge.dll and 2019DaltaZa.exe), the same as ReadValueFromIni and WriteorCreateValueAndIni in
+''' the C# parts.
 ''' </summary>
 Partial Module FileRoutines
+
+    ''' <summary>
+    ''' The text after "[ParameterName]=" on the first line holding it; "" when the file or the key is
+    ''' missing.
+    ''' </summary>
+    Public Function ReadValueFromIni(ByVal ParameterName As String, ByVal IniPath As String) As String
+        If Dir(IniPath) = "" Then Return ""
+        For Each LineString As String In System.IO.File.ReadAllLines(IniPath)
+            If LineString.Contains("[" & ParameterName & "]=") Then Return Mid(LineString, Len(ParameterName) + 4)
+        Next
+        Return ""
+    End Function
 
     ''' <summary>
     ''' Sets the line "[ParameterName]=ValueToWrite": the first line holding that key is replaced, else
