@@ -17,10 +17,8 @@ using System.Windows.Interop;
 using Microsoft.VisualBasic;
 using System.Reflection;
 using System.Linq;
-using ExtensibleStorage;
 using Ribbon;
 
-using RFwebsite;
 namespace Revit.GARRILOR
 {
     [TransactionAttribute(TransactionMode.Manual)]
@@ -69,7 +67,7 @@ namespace Revit.GARRILOR
                 string RFToolsInstallManagerAddInFilePath2019 = AppDataPath + "\\Autodesk\\ApplicationPlugins\\ZenvaRexToolsInstallManager2019.bundle" + "\\" + "ZenvaRexToolsInstallManager2019.addin";
                 string RFToolsCU2019SettingsFilePath = MyDocsPath + "\\RFTools Files\\" + "RFSettings.ini";
 
-                if (File.Exists(RFToolsInstallManagerAddInFilePath2019) == false && FileRoutines.GetValueFromUpdateIni("CreatedByInstallManager2019", RFToolsCU2019SettingsFilePath) == "True")
+                if (File.Exists(RFToolsInstallManagerAddInFilePath2019) == false && ReadValueFromIni("CreatedByInstallManager2019", RFToolsCU2019SettingsFilePath) == "True")
                 {
                     //Delete RFTools settings ini and addin
                     try
@@ -393,11 +391,11 @@ namespace Revit.GARRILOR
                 if (File.Exists(IniFile2))
                 {
                     //Reads current INI set
-                    LocalXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", IniFile2);
-                    LocalAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", IniFile2);
-                    LocalBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", IniFile2);
-                    LocalFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", IniFile2);
-                    LocalRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", IniFile2);
+                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", IniFile2);
+                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", IniFile2);
+                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", IniFile2);
+                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", IniFile2);
+                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", IniFile2);
                 }
                 else
                 {
@@ -405,11 +403,11 @@ namespace Revit.GARRILOR
                     FileRoutines.CreateNewUpdateIni();
 
                     //Read new ini
-                    LocalXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", IniFile2);
-                    LocalAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", IniFile2);
-                    LocalBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", IniFile2);
-                    LocalFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", IniFile2);
-                    LocalRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", IniFile2);
+                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", IniFile2);
+                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", IniFile2);
+                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", IniFile2);
+                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", IniFile2);
+                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", IniFile2);
                 }
 
                 //Check for Web Updater
@@ -440,11 +438,11 @@ namespace Revit.GARRILOR
                 if (File.Exists(WebIniFilePath2))
                 {
                     //Get versions from web file
-                    WebXfmrVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "ParameterXfmr", WebIniFilePath2);
-                    WebAddInsVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "AddIns", WebIniFilePath2);
-                    WebBridgeVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Bridge", WebIniFilePath2);
-                    WebFormGraphVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "FormGraph", WebIniFilePath2);
-                    WebRibbonVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "Ribbon", WebIniFilePath2);
+                    WebXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", WebIniFilePath2);
+                    WebAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", WebIniFilePath2);
+                    WebBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", WebIniFilePath2);
+                    WebFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", WebIniFilePath2);
+                    WebRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", WebIniFilePath2);
 
                     //Create version temp which includes versions
                     versionString = WebXfmrVersion + WebAddInsVersion + WebBridgeVersion + WebFormGraphVersion + WebRibbonVersion;
@@ -463,7 +461,7 @@ namespace Revit.GARRILOR
                 //Read settings ini
                 string IniFilePath3ini = personalF2 + "\\RFTools Files\\" + "RFSettings.ini";
 
-                string IniFilePath3SkipVersion = FileRoutines.GetValueFromUpdateIni(VersionYear + "UpdateVersionToSkip", IniFilePath3ini);
+                string IniFilePath3SkipVersion = ReadValueFromIni(VersionYear + "UpdateVersionToSkip", IniFilePath3ini);
 
                 //If it's the skip version - no reason to continue
                 if (versionString == IniFilePath3SkipVersion)
@@ -536,72 +534,7 @@ namespace Revit.GARRILOR
                 {
                     //Extract the embedded web updater and start it
 
-                    try
-                    {
-                        string WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
-
-                        if (WebUpdaterPath.Contains("C:"))
-                        {
-                            try
-                            {
-                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
-                            }
-                            catch (Exception)
-                            {
-
-                                //Extract if not writable
-                                WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
-                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
-                            }
-
-                        }
-                        else
-                        {
-
-                            try
-                            {
-                                //Extract so that path does not cause issues
-                                WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
-                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
-                            }
-                            catch (Exception)
-                            {
-
-                                //If no write access, use your folder
-                                WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
-                                System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
-                            }
-
-                        }
-
-                        //Start external updater process
-                        string AssemblyPath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Ribbon.dll");
-                        bool DisableVerbRun = false;
-
-                        System.Diagnostics.ProcessStartInfo startInfo = new System.Diagnostics.ProcessStartInfo();
-                        startInfo.UseShellExecute = true;
-
-                        startInfo.FileName = WebUpdaterPath;
-                        
-                        if (!DisableVerbRun)
-                        {
-                            try
-                            {
-                                System.Diagnostics.Process.Start(startInfo);
-
-                            }
-                            catch (Exception)
-                            {
-
-                                startInfo.Verb = "";
-                                System.Diagnostics.Process.Start(startInfo);
-                            }
-                        }
-                    }
-                    catch (Exception)
-                    {
-
-                    }
+                    StartWebUpdater(RibboncsPath2);
 
                 }
                 else
@@ -622,6 +555,80 @@ namespace Revit.GARRILOR
 
             return Result.Succeeded;
 
+        }
+
+        /// <summary>
+        /// Writes the embedded web updater (the _2019DaltaZa resource) as 2019RFToolsWebUpdtr.exe, in the
+        /// updates folder or the temporary folder, and starts it.
+        /// </summary>
+        internal static void StartWebUpdater(string RibboncsPath2)
+        {
+            try
+            {
+                string WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+
+                if (WebUpdaterPath.Contains("C:"))
+                {
+                    try
+                    {
+                        System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                    }
+                    catch (Exception)
+                    {
+
+                        //Extract if not writable
+                        WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                    }
+
+                }
+                else
+                {
+
+                    try
+                    {
+                        //Extract so that path does not cause issues
+                        WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                    }
+                    catch (Exception)
+                    {
+
+                        //If no write access, use your folder
+                        WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
+                    }
+
+                }
+
+                //Start external updater process
+                string AssemblyPath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Ribbon.dll");
+                bool DisableVerbRun = false;
+
+                System.Diagnostics.ProcessStartInfo startInfo = new System.Diagnostics.ProcessStartInfo();
+                startInfo.UseShellExecute = true;
+
+                startInfo.FileName = WebUpdaterPath;
+                
+                if (!DisableVerbRun)
+                {
+                    try
+                    {
+                        System.Diagnostics.Process.Start(startInfo);
+
+                    }
+                    catch (Exception)
+                    {
+
+                        startInfo.Verb = "";
+                        System.Diagnostics.Process.Start(startInfo);
+                    }
+                }
+            }
+            catch (Exception)
+            {
+
+            }
         }
 
         #region Ribbon
@@ -1679,68 +1686,8 @@ namespace Revit.GARRILOR
 
         public static bool WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
-
-            Array allLines = null;
-            List<string> MaterialTags = new List<string>();
-
-            if (File.Exists(IniFilePath))
-            {
-                allLines = File.ReadAllLines(IniFilePath);
-
-                //Create List
-                MaterialTags.AddRange(allLines as IEnumerable<string>);
-
-                Array.Clear(allLines, 0, allLines.Length);
-
-                int i;
-                int valueIndex;
-                valueIndex = -1;
-
-                int NAV;
-                NAV = 0;
-
-                for (i = 0; i <= MaterialTags.Count - 1; i++)
-                {
-                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Text) > 0)
-                    {
-                        valueIndex = i;
-                        break;
-                    }
-                }
-
-                //Add if not existing
-                if (valueIndex == -1)
-                {
-                    MaterialTags.Insert(MaterialTags.Count, "[" + ParameterName + "]=" + ValueToWrite);
-                }
-                else
-                {
-                    MaterialTags[valueIndex] = "[" + ParameterName + "]=" + ValueToWrite;
-                }
-
-                allLines = MaterialTags.ToArray();
-
-                //Write contents
-                IEnumerable<string> allLines2 = null;
-                allLines2 = allLines as IEnumerable<string>;
-                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
-
-                return true;
-            }
-            else
-            {
-                //Add in tag
-                MaterialTags.Add("[" + ParameterName + "]=" + ValueToWrite);
-
-                allLines = MaterialTags.ToArray();
-
-                //Write contents
-                IEnumerable<string> allLines2 = null;
-                allLines2 = allLines as IEnumerable<string>;
-                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
-
-                return true;
-            }
+            FileRoutines.WriteorCreateValueAndIni(IniFilePath, ParameterName, ValueToWrite);
+            return true;
         }
 
         #endregion ReadValueFromIni

@@ -89,6 +89,12 @@ namespace Autodesk.Revit.UI
     {
         public ContextualHelp(ContextualHelpType helpType, string helpPath) { HelpPath = helpPath; }
         public string HelpPath { get; }
+
+        /// <summary>Revit shows the page in the browser; here the host's output notes it.</summary>
+        public void Launch()
+        {
+            Console.WriteLine("Help page: " + HelpPath + (System.IO.File.Exists(HelpPath) ? "" : " (not found)"));
+        }
     }
 
     public class UIControlledApplication

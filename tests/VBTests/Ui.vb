@@ -71,6 +71,14 @@ Public Class Ui
                End Function
     End Function
 
+    ''' <summary>A step: on the message box saying this, note its texts and press the button.</summary>
+    Public Function Answer(ByVal message As String, ByVal button As String) As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   If f.GetType().Name <> "MessageBoxForm" OrElse Not Texts(f).Contains(message) Then Return False
+                   Return Press(f.Text, button)(f)
+               End Function
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Clock.Dispose()
     End Sub

@@ -6,15 +6,24 @@ using System.Text;
 namespace Revit.GARRILOR
 {
     /// <summary>
-    /// Helpers for the key/value settings files that the install manager reads and writes.
+    /// Helpers for the key/value settings files that the install manager and the ribbon read and write.
     /// </summary>
     static class FileRoutines
     {
 
-
-        public static void CreateOrUpdateIni()
+        /// <summary>
+        /// Creates Documents\RFTools Files\Updates\Updates2019.ini with the five libraries at the versions
+        /// the install manager ships (RFInstallManager.LoadRFTools).
+        /// </summary>
+        public static void CreateNewUpdateIni()
         {
-
+            string IniFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\RFTools Files\\Updates\\";
+            Directory.CreateDirectory(IniFolder);
+            WriteorCreateValueAndIni(IniFolder + "Updates2019.ini", "2019ParameterXfmr", "2.0.0.12");
+            WriteorCreateValueAndIni(IniFolder + "Updates2019.ini", "2019AddIns", "2.0.0.12");
+            WriteorCreateValueAndIni(IniFolder + "Updates2019.ini", "2019Bridge", "2.0.0.04");
+            WriteorCreateValueAndIni(IniFolder + "Updates2019.ini", "2019FormGraph", "1.0.0.01");
+            WriteorCreateValueAndIni(IniFolder + "Updates2019.ini", "2019Ribbon", "2.0.0.04");
         }
 
         /// <summary>
