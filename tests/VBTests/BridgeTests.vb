@@ -7,6 +7,7 @@ Public Class BridgeTests
     <Fact>
     Public Sub LicenceStopsTheCommandBeforeTheAddIns()
         Dim dir As String = Fresh("Tower.rvt")
+        Profile(Nothing)
         Using ui As New Ui()
             ui.Add(ui.Press("License Information", "Close"))
             Dim msg As String = ""
@@ -14,7 +15,8 @@ Public Class BridgeTests
             Assert.Equal(Result.Succeeded, result)
             Assert.Contains("License status: Not licensed", ui.Seen.Single())
         End Using
-        Assert.DoesNotContain(AppDomain.CurrentDomain.GetAssemblies(), Function(a) a.GetName().Name = "2019AddIns")
+        ' The Element Tagger of 2019AddIns.dll would have stored its preset file in RFSettings.ini.
+        Assert.False(File.Exists(Settings))
     End Sub
 
     <Fact>

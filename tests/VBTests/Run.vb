@@ -4,6 +4,17 @@ Imports RevitHost
 ''' <summary>The places the tests use: the built parts in out/, the data, and a fresh model copy.</summary>
 Public Module Run
 
+    ''' <summary>
+    ''' The tests work in the folder tests/run names (RF_RUN), a new one if none, not where the test
+    ''' runner puts them: the C:\ and web-address paths of the tools resolve against it.
+    ''' </summary>
+    Sub New()
+        Dim work As String = Environment.GetEnvironmentVariable("RF_RUN")
+        If String.IsNullOrEmpty(work) Then work = Path.Combine(Path.GetTempPath(), "rf-run-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(work)
+        Environment.CurrentDirectory = work
+    End Sub
+
     Public ReadOnly Property Bin As String
         Get
             Return Path.GetDirectoryName(GetType(Run).Assembly.Location) & "/"

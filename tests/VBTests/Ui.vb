@@ -27,9 +27,14 @@ Public Class Ui
     End Property
 
     Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
-        If Steps.Count = 0 Then Exit Sub
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible Then Continue For
+            ' A window no step waits for is noted and closed, so a test never hangs on it.
+            If Steps.Count = 0 Then
+                Seen.Add("Unexpected: " & Texts(f))
+                f.BeginInvoke(New Action(AddressOf f.Close))
+                Exit Sub
+            End If
             If Steps.Peek()(f) Then
                 Steps.Dequeue()
                 Exit Sub
