@@ -44,10 +44,10 @@ namespace Autodesk.Revit.ApplicationServices
         /// <summary>Opens a model file, or returns it when it is open already.</summary>
         internal Document Open(string file, bool asLink)
         {
-            string full = Path.GetFullPath(file);
-            var d = documents.FirstOrDefault(x => Path.GetFullPath(x.PathName) == full);
+            string full = Document.Local(file);
+            var d = documents.FirstOrDefault(x => x.PathName == full);
             if (d != null) return d;
-            d = new Document(this, file, asLink);
+            d = new Document(this, full, asLink);
             documents.Add(d);
             return d;
         }

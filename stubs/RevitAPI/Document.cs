@@ -31,6 +31,9 @@ namespace Autodesk.Revit.DB
             if (!records.Any(r => r.Class == "ProjectInfo")) records.Add(new Record { Id = NextId(), Class = "ProjectInfo", Category = "Project Information", Name = "Project Information" });
         }
 
+        /// <summary>A full path of this machine for a path given the Windows way.</summary>
+        internal static string Local(string path) { return Path.GetFullPath(path.Replace('\\', '/')); }
+
         internal IEnumerable<Record> Elements { get { return records.Where(r => r != info); } }
         internal int NextId() { return records.Max(r => r.Id) + 1; }
         internal Record Find(int id) { return Elements.FirstOrDefault(r => r.Id == id); }
@@ -123,13 +126,13 @@ namespace Autodesk.Revit.DB
 
         public void SaveAs(string filepath, SaveAsOptions options)
         {
-            if (File.Exists(filepath) && !options.OverwriteExistingFile) throw new InvalidOperationException("The file already exists: " + filepath);
+            if (File.Exists(Local(filepath)) && !options.OverwriteExistingFile) throw new InvalidOperationException("The file already exists: " + filepath);
             if (IsWorkshared && options.WorksharingOptions != null && options.WorksharingOptions.SaveAsCentral)
             {
-                info.Set("@central", filepath);
+                info.Set("@central", Local(filepath));
                 if (GetWorksharingCentralModelPath() == null || info.Get("@centralguid") == null) info.Set("@centralguid", Guid.NewGuid().ToString());
             }
-            path = filepath;
+            path = Local(filepath);
             ModelFile.Write(path, records, null);
         }
 
@@ -143,7 +146,7 @@ namespace Autodesk.Revit.DB
                 if (options.ViewId == null || Find(options.ViewId.IntegerValue) == null) throw new ArgumentException("The view to export is not in this document.");
                 exported = exported.Where(r => r.Views.Contains(options.ViewId.IntegerValue));
             }
-            ModelFile.Write(Path.Combine(folder, name), exported.ToList(),
+            ModelFile.Write(Path.Combine(Local(folder), name), exported.ToList(),
                 "NWC export of " + Title + " scope=" + options.ExportScope + (options.ExportScope == NavisworksExportScope.View ? " view=" + options.ViewId : "") +
                 " coordinates=" + options.Coordinates + " links=" + options.ExportLinks + " levels=" + options.DivideFileIntoLevels + " properties=" + options.ConvertElementProperties);
         }
