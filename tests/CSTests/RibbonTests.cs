@@ -143,6 +143,8 @@ public class RibbonTests
         string msg = "";
         try { h.Run(Run.Bin + "2019Ribbon.dll", "Revit.GARRILOR.DocumentationOpen", ref msg); }
         finally { Console.SetOut(console); }
-        Assert.Equal("Help page: " + Run.Bin + "Help/ZenvarexToolsForRevit2019Help.htm (not found)", output.ToString().Trim());
+        // The ribbon's folder is that of the 2019Ribbon.dll loaded first (the one built, or an installed one).
+        string ribbonFolder = Path.GetDirectoryName(typeof(GARRILORRibbon).Assembly.Location) + "/";
+        Assert.StartsWith("Help page: " + ribbonFolder + "Help/ZenvarexToolsForRevit2019Help.htm", output.ToString());
     }
 }

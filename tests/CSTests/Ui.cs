@@ -8,9 +8,9 @@ using Autodesk.Revit.DB;
 using RevitHost;
 
 /// <summary>
-/// Answers the program's message boxes the way a user would: a WinForms timer on the test's thread
-/// presses the button of the first waiting step on the message box that says its text. Any other
-/// message box is noted and closed, so a test never hangs on one it did not expect.
+/// Answers the program's windows the way a user would: a WinForms timer on the test's thread
+/// presses the button of the first waiting step on the window that shows its text. Any other
+/// window is noted and closed, so a test never hangs on one it did not expect.
 /// </summary>
 class Ui : IDisposable
 {
@@ -22,22 +22,23 @@ class Ui : IDisposable
 
     public Ui Answer(string message, string button) { steps.Enqueue(new KeyValuePair<string, string>(message, button)); return this; }
 
-    public static string Texts(Form f)
+    /// <summary>The window's title, its message and the texts of its controls, one per line.</summary>
+    public static string Texts(Control f)
     {
         var text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f);
-        return f.Text + "\n" + text;
+        return string.Join("\n", new[] { f.Text, (string)text }.Concat(f.Controls.Cast<Control>().Select(Texts)).Where(t => !string.IsNullOrEmpty(t)));
     }
 
     private void Tick(object sender, EventArgs e)
     {
-        foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm").ToList())
+        foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToList())
         {
             string texts = Texts(f);
             Seen.Add(texts);
             string button = "OK";
             if (steps.Count > 0 && texts.Contains(steps.Peek().Key)) button = steps.Dequeue().Value;
-            var b = f.Controls.OfType<Button>().FirstOrDefault(c => c.Text == button) ?? f.Controls.OfType<Button>().First();
-            f.BeginInvoke(new Action(b.PerformClick));
+            var b = f.Controls.OfType<Button>().FirstOrDefault(c => c.Text == button);
+            f.BeginInvoke(new Action(() => { if (b != null) b.PerformClick(); else f.Close(); }));
             return;
         }
     }

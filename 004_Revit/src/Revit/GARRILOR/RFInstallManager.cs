@@ -30,7 +30,7 @@ namespace Revit.GARRILOR
         /// <summary>
         /// Folder holding Contents; the component libraries, help pages and user guide go under it.
         /// </summary>
-        private string PerUserInstallFolder = UserAppDataPath + @"\Autodesk\Revit\Addins\" + VersionYear + @"\RushforthToolsForRevit" + VersionYear + @".bundle\";
+        private string PerUserInstallFolder = UserAppDataPath + @"\Autodesk\Revit\Addins\" + VersionYear + @"\ZenvarexToolsForRevit" + VersionYear + @".bundle\";
         /// <summary>
         /// A manifest found under this per-machine folder also counts as already installed, but
         /// updates are always written under the per-user install folder.
