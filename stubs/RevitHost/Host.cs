@@ -49,7 +49,7 @@ namespace RevitHost
         {
             var app = (IExternalApplication)Assembly.LoadFrom(Local(assembly)).CreateInstance(className);
             if (app == null) throw new TypeLoadException(className + " is not in " + assembly);
-            Applications.Add(new KeyValuePair<string, IExternalApplication>(className, app));
+            Applications.Add(new KeyValuePair<string, IExternalApplication>(className + " (" + Local(assembly) + ")", app));
         }
 
         public void Startup()

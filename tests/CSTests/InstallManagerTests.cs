@@ -21,7 +21,7 @@ public class InstallManagerTests
     public void TheFirstStartInstallsTheLibrariesManifestAndHelp()
     {
         Run.Profile();
-        Assert.Contains("OnStartup Revit.GARRILOR.RFInstallManager: Succeeded", StartInstallManager());
+        Assert.Contains("OnStartup Revit.GARRILOR.RFInstallManager (" + Run.Bin + "RFInstallManager.dll): Succeeded", StartInstallManager());
         foreach (var l in Libraries) Assert.Equal(File.ReadAllBytes(Run.Bin + l), File.ReadAllBytes(Contents + l));
         Assert.Contains("<FullClassName>Revit.GARRILOR.GARRILORRibbon</FullClassName>", File.ReadAllText(Addins + "ZenvarexToolsForRevit2019.addin"));
         Assert.Contains("Element Tagger", File.ReadAllText(Contents + "Help/ZenvarexToolsForRevit2019Help.htm"));
@@ -63,8 +63,7 @@ public class InstallManagerTests
             {
                 // The ribbon is built with WPF images, so here its start-up ends there.
                 h.Startup();
-                Assert.Contains("OnStartup Revit.GARRILOR.GARRILORRibbon: Failed", h.Out.ToString());
-                Assert.Equal(Contents + "2019Ribbon.dll", ((object)h.Applications.Single().Value).GetType().Assembly.Location);
+                Assert.Contains("OnStartup Revit.GARRILOR.GARRILORRibbon (" + Contents + "2019Ribbon.dll): Failed", h.Out.ToString());
                 h.Open(Run.Fresh("Tower.rvt") + "Tower.rvt");
                 string msg = "";
                 Assert.Equal(Result.Succeeded, h.Run(Contents + "2019Bridge.dll", "Revit.GARRILOR.UpdateElementTag", ref msg));

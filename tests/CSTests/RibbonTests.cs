@@ -35,7 +35,7 @@ public class RibbonTests
         Write(manifest, "<RevitAddIns />");
         var h = Run.Host("2019Ribbon.dll Revit.GARRILOR.GARRILORRibbon");
         h.Startup();
-        Assert.Contains("OnStartup Revit.GARRILOR.GARRILORRibbon: Succeeded", h.Out.ToString());
+        Assert.Contains("OnStartup Revit.GARRILOR.GARRILORRibbon (" + Run.Bin + "2019Ribbon.dll): Succeeded", h.Out.ToString());
         Assert.False(File.Exists(Settings));
         Assert.False(File.Exists(manifest));
         Assert.Equal("", h.Ribbon());
