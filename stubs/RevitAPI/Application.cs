@@ -42,12 +42,12 @@ namespace Autodesk.Revit.ApplicationServices
         internal void RaiseFailuresProcessing(FailuresProcessingEventArgs e) { FailuresProcessing?.Invoke(this, e); }
 
         /// <summary>Opens a model file, or returns it when it is open already.</summary>
-        internal Document Open(string file, bool asLink)
+        internal Document Open(string file)
         {
             string full = Document.Local(file);
             var d = documents.FirstOrDefault(x => x.PathName == full);
             if (d != null) return d;
-            d = new Document(this, full, asLink);
+            d = new Document(this, full);
             documents.Add(d);
             return d;
         }
@@ -59,7 +59,7 @@ namespace Autodesk.Revit.ApplicationServices
         /// </summary>
         internal Document OpenAndActivate(string file, bool detach)
         {
-            var d = Open(file, false);
+            var d = Open(file);
             if (detach && d.IsWorkshared) d.info.Set("@central", null);
             var missing = d.Elements.Where(r => r.Class == "RevitLinkType" && d.LinkDocument(r) == null).Select(r => r.Name).ToList();
             if (missing.Count > 0)
@@ -162,7 +162,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public Entity(Schema schema) { Schema = schema; }
         internal Entity(Schema schema, Dictionary<string, string> values) { Schema = schema; Values = values; }
         public Schema Schema { get; }
-        public bool IsValid() { return Schema != null; }
         public T Get<T>(Field field) { return Values.TryGetValue(field.FieldName, out var v) ? (T)(object)v : default(T); }
         public void Set<T>(Field field, T value) { Values[field.FieldName] = (string)(object)value; }
     }

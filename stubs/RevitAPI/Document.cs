@@ -15,16 +15,15 @@ namespace Autodesk.Revit.DB
         internal ApplicationServices.Application app;
         internal List<Record> records;
         internal Record info;
-        internal bool inTransaction, isLink;
+        internal bool inTransaction;
         internal List<FailureMessageAccessor> failures = new List<FailureMessageAccessor>();
         internal Dictionary<int, Document> links = new Dictionary<int, Document>();
         private string path;
 
-        internal Document(ApplicationServices.Application application, string file, bool asLink)
+        internal Document(ApplicationServices.Application application, string file)
         {
             app = application;
             path = file;
-            isLink = asLink;
             records = ModelFile.Read(file);
             info = records.FirstOrDefault(r => r.Class == "Document");
             if (info == null) records.Insert(0, info = new Record { Id = 0, Class = "Document", Name = Path.GetFileNameWithoutExtension(file) });
@@ -50,7 +49,7 @@ namespace Autodesk.Revit.DB
             if (!links.TryGetValue(linkType.Id, out var d))
             {
                 string file = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(path)), linkType.Link);
-                d = File.Exists(file) ? app.Open(file, true) : null;
+                d = File.Exists(file) ? app.Open(file) : null;
                 links[linkType.Id] = d;
             }
             return d;
@@ -59,7 +58,6 @@ namespace Autodesk.Revit.DB
         public ApplicationServices.Application Application { get { return app; } }
         public string PathName { get { return path; } }
         public string Title { get { return Path.GetFileNameWithoutExtension(path); } }
-        public bool IsLinked { get { return isLink; } }
         public bool IsWorkshared { get { return info.Flag("@workshared"); } }
         public Guid WorksharingCentralGUID { get { return info.Get("@centralguid") != null ? new Guid(info.Get("@centralguid")) : Guid.Empty; } }
 
@@ -368,7 +366,6 @@ namespace Autodesk.Revit.DB
         private readonly FailureSeverity severity;
         internal FailureMessageAccessor(FailureSeverity s, string text) { severity = s; Text = text; }
         public FailureSeverity GetSeverity() { return severity; }
-        public string GetDescriptionText() { return Text; }
     }
 
     public class FailuresAccessor

@@ -2,7 +2,6 @@
 // project calls. As in Revit, every lookup hands out a new wrapper around the element's data, so
 // two wrappers of one element are equal only through their ids.
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.Revit.DB.ExtensibleStorage;
@@ -27,18 +26,11 @@ namespace Autodesk.Revit.DB
 
     public class LinkElementId
     {
-        internal LinkElementId(ElementId linkInstance, ElementId linked) { LinkInstanceId = linkInstance; LinkedElementId = linked; }
-        public ElementId LinkInstanceId { get; }
+        internal LinkElementId(ElementId linked) { LinkedElementId = linked; }
         public ElementId LinkedElementId { get; }
     }
 
-    public class ElementSet : IEnumerable
-    {
-        private readonly List<Element> items = new List<Element>();
-        public void Insert(Element e) { items.Add(e); }
-        public int Size { get { return items.Count; } }
-        public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
-    }
+    public class ElementSet { }
 
     public class Element
     {
@@ -281,8 +273,7 @@ namespace Autodesk.Revit.DB
         {
             get
             {
-                if (rec.Get("@linked") != null) return new LinkElementId(new ElementId(int.Parse(rec.Get("@linkinstance"))), new ElementId(int.Parse(rec.Get("@linked"))));
-                return new LinkElementId(ElementId.InvalidElementId, TaggedLocalElementId);
+                return new LinkElementId(rec.Get("@linked") != null ? new ElementId(int.Parse(rec.Get("@linked"))) : TaggedLocalElementId);
             }
         }
 
@@ -338,7 +329,6 @@ namespace Autodesk.Revit.DB
         }
 
         public Definition Definition { get; }
-        public bool HasValue { get { return value != ""; } }
 
         public StorageType StorageType
         {

@@ -100,8 +100,6 @@ namespace RevitHost
 
         public static string Describe(Document doc) { return string.Join(Environment.NewLine, doc.records.Select(r => r.ToString())); }
 
-        public static void Save(Document doc) { ModelFile.Write(doc.PathName, doc.records, null); }
-
         [STAThread]
         public static int Main(string[] args)
         {
@@ -145,7 +143,7 @@ namespace RevitHost
             if (doc != null)
             {
                 host.Out.WriteLine("Model " + doc.PathName + ":" + Environment.NewLine + Describe(doc));
-                if (save) { Save(doc); host.Out.WriteLine("Saved " + doc.PathName); }
+                if (save) { doc.Save(new Autodesk.Revit.DB.SaveOptions()); host.Out.WriteLine("Saved " + doc.PathName); }
             }
             host.Shutdown();
             return code;
