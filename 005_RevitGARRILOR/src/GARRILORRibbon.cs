@@ -1686,8 +1686,68 @@ namespace Revit.GARRILOR
 
         public static bool WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
-            FileRoutines.WriteorCreateValueAndIni(IniFilePath, ParameterName, ValueToWrite);
-            return true;
+
+            Array allLines = null;
+            List<string> MaterialTags = new List<string>();
+
+            if (File.Exists(IniFilePath))
+            {
+                allLines = File.ReadAllLines(IniFilePath);
+
+                //Create List
+                MaterialTags.AddRange(allLines as IEnumerable<string>);
+
+                Array.Clear(allLines, 0, allLines.Length);
+
+                int i;
+                int valueIndex;
+                valueIndex = -1;
+
+                int NAV;
+                NAV = 0;
+
+                for (i = 0; i <= MaterialTags.Count - 1; i++)
+                {
+                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Text) > 0)
+                    {
+                        valueIndex = i;
+                        break;
+                    }
+                }
+
+                //Add if not existing
+                if (valueIndex == -1)
+                {
+                    MaterialTags.Insert(MaterialTags.Count, "[" + ParameterName + "]=" + ValueToWrite);
+                }
+                else
+                {
+                    MaterialTags[valueIndex] = "[" + ParameterName + "]=" + ValueToWrite;
+                }
+
+                allLines = MaterialTags.ToArray();
+
+                //Write contents
+                IEnumerable<string> allLines2 = null;
+                allLines2 = allLines as IEnumerable<string>;
+                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+
+                return true;
+            }
+            else
+            {
+                //Add in tag
+                MaterialTags.Add("[" + ParameterName + "]=" + ValueToWrite);
+
+                allLines = MaterialTags.ToArray();
+
+                //Write contents
+                IEnumerable<string> allLines2 = null;
+                allLines2 = allLines as IEnumerable<string>;
+                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+
+                return true;
+            }
         }
 
         #endregion ReadValueFromIni
