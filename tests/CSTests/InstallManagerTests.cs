@@ -67,7 +67,7 @@ public class InstallManagerTests
                 h.Open(Run.Fresh("Tower.rvt") + "Tower.rvt");
                 string msg = "";
                 Assert.Equal(Result.Succeeded, h.Run(Contents + "2019Bridge.dll", "Revit.GARRILOR.UpdateElementTag", ref msg));
-                Assert.Equal(0, ui.Pending);
+                Assert.Equal("", ui.Waiting);
                 Assert.Contains("License status: Not licensed", ui.Seen.Last());
             }
         }

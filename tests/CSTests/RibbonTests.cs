@@ -66,7 +66,7 @@ public class RibbonTests
         using (var ui = new Ui().Answer("Would you like to open DraftXL to review?", "No"))
         {
             h.Open(dir + "Tower.rvt");
-            Assert.Equal(0, ui.Pending);
+            Assert.Equal("", ui.Waiting);
             Assert.StartsWith("DraftXL: Updated Excel Files Found", ui.Seen.Single());
         }
     }
@@ -94,7 +94,7 @@ public class RibbonTests
         {
             // The updater is a WPF program, so here it starts and stops at once for want of WPF.
             Assert.Contains("probing location: '" + Updater + "'", Run.Started(() => Shutdown(ui), "PresentationFramework"));
-            Assert.Equal(0, ui.Pending);
+            Assert.Equal("", ui.Waiting);
         }
         Assert.Equal(File.ReadAllBytes(Run.Bin + "2019DaltaZa.exe"), File.ReadAllBytes(Updater));
     }
@@ -107,7 +107,7 @@ public class RibbonTests
         using (var ui = new Ui().Answer("Would you like to update now?", "No").Answer("Would you like to skip this update?", "Yes").Answer("Skipped.", "OK"))
         {
             Shutdown(ui);
-            Assert.Equal(0, ui.Pending);
+            Assert.Equal("", ui.Waiting);
             // With no web version file, the versions on offer are named "Temp".
             Assert.Equal("Temp", GARRILORRibbon.ReadValueFromIni("2019UpdateVersionToSkip", Settings));
             Shutdown(ui);
@@ -117,7 +117,7 @@ public class RibbonTests
         using (var ui = new Ui().Answer("Would you like to update now?", "No").Answer("Would you like to skip this update?", "No"))
         {
             Shutdown(ui);
-            Assert.Equal(0, ui.Pending);
+            Assert.Equal("", ui.Waiting);
         }
     }
 

@@ -10,13 +10,15 @@ using RevitHost;
 /// <summary>
 /// Answers the program's windows the way a user would: a WinForms timer on the test's thread
 /// presses the button of the first waiting step on the window that shows its text. Any other
-/// window is noted and closed, so a test never hangs on one it did not expect.
+/// window is noted and closed, so a test never hangs on one it did not expect, and a step whose
+/// window never comes is named by Waiting once the run is over.
 /// </summary>
 class Ui : IDisposable
 {
     private readonly Queue<KeyValuePair<string, string>> steps = new Queue<KeyValuePair<string, string>>();
     private readonly Timer clock = new Timer { Interval = 40 };
     public readonly List<string> Seen = new List<string>();
+    private int done;
 
     public Ui() { clock.Tick += Tick; clock.Start(); }
 
@@ -36,14 +38,16 @@ class Ui : IDisposable
             string texts = Texts(f);
             Seen.Add(texts);
             string button = "OK";
-            if (steps.Count > 0 && texts.Contains(steps.Peek().Key)) button = steps.Dequeue().Value;
+            if (steps.Count > 0 && texts.Contains(steps.Peek().Key)) { button = steps.Dequeue().Value; done++; }
             var b = f.Controls.OfType<Button>().FirstOrDefault(c => c.Text == button);
             f.BeginInvoke(new Action(() => { if (b != null) b.PerformClick(); else f.Close(); }));
             return;
         }
     }
 
-    public int Pending { get { return steps.Count; } }
+    /// <summary>The step still waiting for its window, or "" when every step was answered.</summary>
+    public string Waiting { get { return steps.Count == 0 ? "" : "step " + (done + 1) + ", a window saying \"" + steps.Peek().Key + "\""; } }
+
     public void Dispose() { clock.Dispose(); }
 }
 

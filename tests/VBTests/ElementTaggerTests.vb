@@ -253,9 +253,10 @@ Public Class ElementTaggerTests
         Using ui As New Ui()
             ui.Add(ui.Press("Element Tagger", "", Sub(f)
                                                       AllInView(f)
+                                                      ' Queued now, the Cancel click is handled at the run's first checkpoint.
+                                                      f.BeginInvoke(New Action(AddressOf Ctl(Of Button)(f, "CancelButton").PerformClick))
                                                       Ctl(Of Button)(f, "ButtonApplyTags").PerformClick()
                                                   End Sub))
-            ui.Add(ui.Press("Element Tagger", "", Sub(f) Ctl(Of Button)(f, "CancelButton").PerformClick()))
             ui.Add(ui.Press("User Cancelled", "OK"))
             ui.Add(Finish(ui))
             ui.Add(CloseTagger(ui))

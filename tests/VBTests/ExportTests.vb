@@ -143,9 +143,10 @@ Public Class ExportTests
         Using ui As New Ui()
             ui.Add(ui.Press("RVT/NWC Export", "", Sub(f)
                                                       Ui.Find(Of ComboBox)(f, "SaveLocationComboBox").Text = out
+                                                      ' Queued now, the Cancel click is handled at the export's first checkpoint.
+                                                      f.BeginInvoke(New Action(AddressOf Ui.Find(Of Button)(f, "CancelButton").PerformClick))
                                                       Ui.Find(Of Button)(f, "ExportButton").PerformClick()
                                                   End Sub))
-            ui.Add(ui.Press("RVT/NWC Export", "Cancel"))
             ui.Add(ui.Answer("User Cancelled.", "OK"))
             ui.Add(ui.Press("RVT/NWC Export", "", Sub(f) f.Close()))
             RunExport(Open(dir & "export/Host.rvt"), ui)

@@ -2,7 +2,9 @@
 ''' Answers the program's windows the way a user would. A WinForms timer on the test's own thread
 ''' looks at the open forms; the first step still waiting acts on the form it is meant for and
 ''' returns True, and the next step waits for its form. Each action is posted to the form, so a
-''' click that opens another modal window leaves the timer free to answer that one too.
+''' click that opens another modal window leaves the timer free to answer that one too. A step
+''' that waits a minute for its form gives up: from then on every open form is closed, and the
+''' test fails naming that step.
 ''' </summary>
 Public Class Ui
     Implements IDisposable
@@ -11,6 +13,9 @@ Public Class Ui
     Private WithEvents Clock As New Timer With {.Interval = 40}
     ''' <summary>Title and texts of every form a step acted on, in order.</summary>
     Public ReadOnly Seen As New List(Of String)
+    Private Done As Integer
+    Private LastStep As Date = Date.Now
+    Private GaveUp As String = ""
 
     Public Sub New()
         Clock.Start()
@@ -27,8 +32,12 @@ Public Class Ui
     End Property
 
     Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not f.Visible Then Continue For
+        Dim open As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
+        For Each f As Form In open
+            If GaveUp <> "" Then
+                f.BeginInvoke(New Action(AddressOf f.Close))
+                Continue For
+            End If
             ' A window no step waits for is noted and closed, so a test never hangs on it.
             If Steps.Count = 0 Then
                 Seen.Add("Unexpected: " & Texts(f))
@@ -37,9 +46,15 @@ Public Class Ui
             End If
             If Steps.Peek()(f) Then
                 Steps.Dequeue()
+                Done += 1
+                LastStep = Date.Now
                 Exit Sub
             End If
         Next
+        If GaveUp = "" AndAlso Steps.Count > 0 AndAlso Date.Now - LastStep > TimeSpan.FromMinutes(1) Then
+            GaveUp = "Gave up after a minute waiting on step " & (Done + 1) & "; open: " & String.Join(" | ", open.Select(Function(f) f.Text))
+            Seen.Add(GaveUp)
+        End If
     End Sub
 
     ''' <summary>Every text shown on the form and its controls, one per line.</summary>
@@ -86,6 +101,7 @@ Public Class Ui
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Clock.Dispose()
+        If GaveUp <> "" Then Throw New TimeoutException(GaveUp)
     End Sub
 
 End Class
