@@ -116,6 +116,7 @@ Public Class UpdateFreeMove : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -147,6 +148,7 @@ Public Class UpdateCircuitTagForSchedule : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -178,6 +180,7 @@ Public Class UpdateRaytraceMoveToClosestWall : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -209,6 +212,7 @@ Public Class UpdateRaytraceElementCreatorSub : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -241,6 +245,7 @@ Public Class UpdateOpenSelectedLink : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -273,6 +278,7 @@ Public Class UpdateReloadCADLink : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -304,6 +310,7 @@ Public Class UpdateOtherTool2 : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -335,6 +342,7 @@ Public Class UpdateSetRevitIniValues : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -463,6 +471,7 @@ Public Class UpdateRaytraceMoveDown : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -494,6 +503,7 @@ Public Class UpdateRaytraceMoveUp : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 
@@ -525,6 +535,7 @@ Public Class UpdateOpenProjectFolder : Implements IExternalCommand
         aArgs(1) = message
         aArgs(2) = elements
         Dim ret = instance.GetType.InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, instance, aArgs)
+        message = aArgs(1)
 
         Return ret
 

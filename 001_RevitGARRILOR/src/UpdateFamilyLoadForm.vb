@@ -27,6 +27,7 @@ Public Class UpdateFamilyLoadForm
 
 		If (Dir(UpdaterPath) = "") Then
 			MsgBox("This tool has not been completed yet and will be updated at a later time.")
+			Return Result.Cancelled
 		Else
 			GetFileUpdates(UpdaterPath, NetworkDLLPath)
 
@@ -45,7 +46,9 @@ Public Class UpdateFamilyLoadForm
 			'Use InvokeMember to get around Revit unload-dependency issues
 
 			'returns integer value that can be cast to Result object
-			Return x.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, x, xrevit)
+			Dim ret = x.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, x, xrevit)
+			message = xrevit(1)
+			Return ret
 
 		End If
 

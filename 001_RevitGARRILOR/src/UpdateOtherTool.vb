@@ -143,7 +143,9 @@ Public Class UpdateAshraeViewer
 			'Use InvokeMember to get around Revit unload-dependency issues
 
 			'returns integer value that can be cast to Result object
-			Return x.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, x, xrevit)
+			Dim ret = x.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, x, xrevit)
+			message = xrevit(1)
+			Return ret
 
 		Else
 

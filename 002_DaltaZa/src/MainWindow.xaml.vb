@@ -179,27 +179,27 @@ tryFilesAgain:
         Dim FilesToUpdate() As String
         ReDim Preserve FilesToUpdate(0)
         Dim UpdateCount As Integer = 0
-        If WebVersion_ParameterXfmr > CurrentVersion_ParameterXfmr Or PerformForceUpdate Or PerformWindowsUpdate Then
+        If CompareVersions(WebVersion_ParameterXfmr, CurrentVersion_ParameterXfmr) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
             ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
             FilesToUpdate(UpdateCount) = VersionYear & "ParameterXfmr.dll"
             UpdateCount += 1
         End If
-        If WebVersion_AddIns > CurrentVersion_AddIns Or PerformForceUpdate Or PerformWindowsUpdate Then
+        If CompareVersions(WebVersion_AddIns, CurrentVersion_AddIns) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
             ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
             FilesToUpdate(UpdateCount) = VersionYear & "AddIns.dll"
             UpdateCount += 1
         End If
-        If WebVersion_Bridge > CurrentVersion_Bridge Or PerformForceUpdate Or PerformWindowsUpdate Then
+        If CompareVersions(WebVersion_Bridge, CurrentVersion_Bridge) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
             ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
             FilesToUpdate(UpdateCount) = VersionYear & "Bridge.dll"
             UpdateCount += 1
         End If
-        If WebVersion_FormGraph > CurrentVersion_FormGraph Or PerformForceUpdate Or PerformWindowsUpdate Then
+        If CompareVersions(WebVersion_FormGraph, CurrentVersion_FormGraph) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
             ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
             FilesToUpdate(UpdateCount) = VersionYear & "FormGraph.dll"
             UpdateCount += 1
         End If
-        If WebVersion_Ribbon > CurrentVersion_Ribbon Or PerformForceUpdate Then
+        If CompareVersions(WebVersion_Ribbon, CurrentVersion_Ribbon) > 0 Or PerformForceUpdate Then
             ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
             FilesToUpdate(UpdateCount) = VersionYear & "Ribbon.dll"
             UpdateCount += 1
@@ -391,6 +391,7 @@ continueBackgroundWorker:
                 Next
             Catch ex As Exception
                 If Not QuietInstall Then MsgBox("Error: " & ex.Message)
+                FailedToUpdate = True
             End Try
 
             If FailedToUpdate Then

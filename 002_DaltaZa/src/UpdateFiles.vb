@@ -14,6 +14,16 @@ Module UpdateFiles
     End Sub
 
     ''' <summary>
+    ''' Compares two versions part by part as numbers, so 2.0.0.9 is older than 2.0.0.12; text that
+    ''' is not a version is compared as text. Less than 0: Version1 is older than Version2.
+    ''' </summary>
+    Public Function CompareVersions(ByVal Version1 As String, ByVal Version2 As String) As Integer
+        Dim V1, V2 As Version
+        If Version.TryParse(Version1, V1) AndAlso Version.TryParse(Version2, V2) Then Return V1.CompareTo(V2)
+        Return String.CompareOrdinal(Version1, Version2)
+    End Function
+
+    ''' <summary>
     ''' Creates Updates2019.ini with the five libraries at version 1.0.0, the version the updater
     ''' takes for libraries it has no record of.
     ''' </summary>

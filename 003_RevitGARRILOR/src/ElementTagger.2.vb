@@ -425,7 +425,7 @@ Partial Public Class ElementTagger
     Private Sub FilterFamilyTypeList()
         Me.ComboBoxTagType.Items.Clear()
         Dim MySelectedCategory As Autodesk.Revit.DB.Category = GetCategoryFromString(Me.ComboBoxCategory.Text)
-        Dim TempElementIDCollection As ICollection(Of Autodesk.Revit.DB.Element)
+        Dim TempElementIDCollection As ICollection(Of Autodesk.Revit.DB.Element) = New List(Of Autodesk.Revit.DB.Element)
         Dim ArrayOfTypeNames() As String
         Dim iCount As Integer = 0
 

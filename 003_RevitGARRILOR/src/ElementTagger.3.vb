@@ -13,10 +13,10 @@ Partial Public Class ElementTagger
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Persists between calls; an element in this list skips every later deletion block,
-    ''' including elements added only because no tags were found on them.
+    ''' Persists between calls; an element in a view (its pair) in this list skips every later
+    ''' deletion block in that view, including pairs added only because no tags were found on them.
     ''' </summary>
-    Private ListOfPurgedElements As New List(Of Element)
+    Private ListOfPurgedElements As New List(Of ElementViewPair)
 
 #Disable Warning BC41999
 #Region "Form Events"
@@ -74,6 +74,8 @@ Partial Public Class ElementTagger
                     ElseIf CurrentParent = "Structural Trusses" And CurrentTag = "Structural Truss Tags" Then
                         Exit Select
                     ElseIf CurrentParent = "HVAC Zones" And CurrentTag = "Zone Tags" Then
+                        Exit Select
+                    ElseIf CurrentTag = "Multi-Category Tags" Then
                         Exit Select
                     ElseIf CurrentParent.Length > 1 And CurrentTag.Length > 1 Then
                         ' Drops the last letter of the plural category name and requires the
@@ -144,10 +146,10 @@ Partial Public Class ElementTagger
 
             'No existing tags to remove from this Element
             If ExistingTags.Count = 0 Then
-                ' With no tags to delete, the element is marked as handled at once, so the
-                ' deletion blocks below find nothing to do for it.
-                If Not ListOfPurgedElements.Contains(CurrentElementViewPair.Elem) Then
-                    ListOfPurgedElements.Add(CurrentElementViewPair.Elem)
+                ' With no tags to delete, the element is marked as handled in this view at once,
+                ' so the deletion blocks below find nothing to do for it there.
+                If Not ListOfPurgedElements.Contains(CurrentElementViewPair) Then
+                    ListOfPurgedElements.Add(CurrentElementViewPair)
                 End If
             End If
 
@@ -159,14 +161,14 @@ Partial Public Class ElementTagger
                 If CurrentTagCreationProperty.Param1 = "" Then
                     'If we don't have a param 1, assume no parameters are set at all, and we'll just add a tag regardless
                     If CheckBoxDeleteExistingTags.Checked Then
-                        ' The whole list is deleted on the first pass; the element then joins
-                        ' ListOfPurgedElements, so later passes and later calls delete
-                        ' nothing.
+                        ' The whole list is deleted on the first pass; the element's pair then
+                        ' joins ListOfPurgedElements, so later passes and later calls delete
+                        ' nothing in this view.
                         For Each ExistingTag In ExistingTags
                             If ExistingTags.Count > 0 Then
                                 'Purged elements...for when 'Delete Existing tags' is checked.
-                                If Not ListOfPurgedElements.Contains(CurrentElementViewPair.Elem) Then
-                                    ListOfPurgedElements.Add(CurrentElementViewPair.Elem)
+                                If Not ListOfPurgedElements.Contains(CurrentElementViewPair) Then
+                                    ListOfPurgedElements.Add(CurrentElementViewPair)
                                     MyDoc.Delete(ExistingTags)
                                 End If
                             End If
@@ -196,8 +198,8 @@ Partial Public Class ElementTagger
                             For Each ExistingTag In ExistingTags
                                 If ExistingTags.Count > 0 Then
                                     'Purged elements...for when 'Delete Existing tags' is checked.
-                                    If Not ListOfPurgedElements.Contains(CurrentElementViewPair.Elem) Then
-                                        ListOfPurgedElements.Add(CurrentElementViewPair.Elem)
+                                    If Not ListOfPurgedElements.Contains(CurrentElementViewPair) Then
+                                        ListOfPurgedElements.Add(CurrentElementViewPair)
                                         MyDoc.Delete(ExistingTags)
                                     End If
                                 End If
@@ -266,8 +268,8 @@ Partial Public Class ElementTagger
                     For Each ExistingTag In ExistingTags
                         If ExistingTags.Count > 0 Then
                             'Purged elements...for when 'Delete Existing tags' is checked.
-                            If Not ListOfPurgedElements.Contains(CurrentElementViewPair.Elem) Then
-                                ListOfPurgedElements.Add(CurrentElementViewPair.Elem)
+                            If Not ListOfPurgedElements.Contains(CurrentElementViewPair) Then
+                                ListOfPurgedElements.Add(CurrentElementViewPair)
                                 MyDoc.Delete(ExistingTags)
                             End If
                         End If

@@ -215,10 +215,10 @@ Partial Public Class ElementTagger
 
         'Offset internalPoint points to link transform
         Dim LinkOrigin As XYZ = New XYZ(LinkTransform.Origin.X, LinkTransform.Origin.Y, LinkTransform.Origin.Z)
-        ' The location is moved by the link origin first, then rotated about that origin by the
-        ' angle of the link's X basis. Example: origin (10,0,0), BasisX (0,1,0) and local point
-        ' (1,0,0) give (11,0,0), then (10,1,0) after the π/2 turn. Only a turn about Z is applied
-        ' here.
+        ' The location, and below the anchors, are moved by the link origin first, then rotated
+        ' about that origin by the angle of the link's X basis. Example: origin (10,0,0), BasisX
+        ' (0,1,0) and local point (1,0,0) give (11,0,0), then (10,1,0) after the π/2 turn. Only a
+        ' turn about Z is applied here.
         NewElementLocation = New XYZ(NewElementLocation.X + LinkOrigin.X, NewElementLocation.Y + LinkOrigin.Y, NewElementLocation.Z + LinkOrigin.Z)
 
         'Do rotation corrections according to the link file transform
@@ -255,25 +255,24 @@ Partial Public Class ElementTagger
 
         If Not BBxyz Is Nothing Then
             'use the correct bounding box to find the actual element bounding box
-            TopLeft = New XYZ(BBxyz.Min.X + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z)
-            TopCenter = New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z)
-            TopRight = New XYZ(BBxyz.Max.X + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z)
+            TopLeft = ThisTransform.OfPoint(New XYZ(BBxyz.Min.X + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z))
+            TopCenter = ThisTransform.OfPoint(New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z))
+            TopRight = ThisTransform.OfPoint(New XYZ(BBxyz.Max.X + LinkOrigin.X, BBxyz.Max.Y + LinkOrigin.Y, BBxyz.Max.Z + LinkOrigin.Z))
 
-            MiddleLeft = New XYZ(BBxyz.Min.X + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z)
-            MiddleCenter = New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z)
-            MiddleRight = New XYZ(BBxyz.Max.X + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z)
+            MiddleLeft = ThisTransform.OfPoint(New XYZ(BBxyz.Min.X + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z))
+            MiddleCenter = ThisTransform.OfPoint(New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z))
+            MiddleRight = ThisTransform.OfPoint(New XYZ(BBxyz.Max.X + LinkOrigin.X, (BBxyz.Min.Y + BBxyz.Max.Y) / 2 + LinkOrigin.Y, (BBxyz.Min.Z + BBxyz.Max.Z) / 2 + LinkOrigin.Z))
 
-            BottomLeft = New XYZ(BBxyz.Min.X + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z)
-            BottomCenter = New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z)
-            BottomRight = New XYZ(BBxyz.Max.X + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z)
+            BottomLeft = ThisTransform.OfPoint(New XYZ(BBxyz.Min.X + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z))
+            BottomCenter = ThisTransform.OfPoint(New XYZ((BBxyz.Min.X + BBxyz.Max.X) / 2 + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z))
+            BottomRight = ThisTransform.OfPoint(New XYZ(BBxyz.Max.X + LinkOrigin.X, BBxyz.Min.Y + LinkOrigin.Y, BBxyz.Min.Z + LinkOrigin.Z))
         End If
 
         'Get the bounding box (even if the location above may be right...
         Dim BoundingBox As BoundingBoxXYZ = CurrentElementViewPair.Elem.BoundingBox(CurrentElementViewPair.View)
         If Not BoundingBox Is Nothing Then
-            ' Centre of the view-specific box, without the link origin shift applied to the other
-            ' anchors.
-            ViewCenter = New XYZ((BoundingBox.Max.X + BoundingBox.Min.X) / 2, (BoundingBox.Max.Y + BoundingBox.Min.Y) / 2, (BoundingBox.Max.Z + BoundingBox.Min.Z) / 2)
+            ' Centre of the view-specific box, placed by the link like the other anchors.
+            ViewCenter = ThisTransform.OfPoint(New XYZ((BoundingBox.Max.X + BoundingBox.Min.X) / 2 + LinkOrigin.X, (BoundingBox.Max.Y + BoundingBox.Min.Y) / 2 + LinkOrigin.Y, (BoundingBox.Max.Z + BoundingBox.Min.Z) / 2 + LinkOrigin.Z))
         End If
 
         ' OffsetFrom must match these texts exactly. Any other text falls to the Else branch. Each
@@ -386,6 +385,8 @@ Partial Public Class ElementTagger
                     ElseIf CurrentTagCreationProperty.OffsetXOperand = "Times" Then
                         RawOffsetXValue = ConvertSelectedUnitsToFeet(CurrentTagCreationProperty.OffsetUnits, InitialRawOffsetXValue) * CDbl(RawOffsetXString) * CurrentTagCreationProperty.XFactor
                     ElseIf CurrentTagCreationProperty.OffsetXOperand = "Divided By" Then
+                        ' A parameter of 0 would give an endless offset; it is handled as a failed read.
+                        If CDbl(RawOffsetXString) = 0 Then Throw New DivideByZeroException()
                         RawOffsetXValue = ConvertSelectedUnitsToFeet(CurrentTagCreationProperty.OffsetUnits, InitialRawOffsetXValue) / CDbl(RawOffsetXString) * CurrentTagCreationProperty.XFactor
                     End If
                 Catch ex As Exception
@@ -448,6 +449,7 @@ Partial Public Class ElementTagger
                     ElseIf CurrentTagCreationProperty.OffsetYOperand = "Times" Then
                         RawOffsetYValue = ConvertSelectedUnitsToFeet(CurrentTagCreationProperty.OffsetUnits, InitialRawOffsetYValue) * CDbl(RawOffsetYString) * CurrentTagCreationProperty.Yfactor
                     ElseIf CurrentTagCreationProperty.OffsetYOperand = "Divided By" Then
+                        If CDbl(RawOffsetYString) = 0 Then Throw New DivideByZeroException()
                         RawOffsetYValue = ConvertSelectedUnitsToFeet(CurrentTagCreationProperty.OffsetUnits, InitialRawOffsetYValue) / CDbl(RawOffsetYString) * CurrentTagCreationProperty.Yfactor
                     End If
                 Catch ex As Exception

@@ -140,7 +140,7 @@ Partial Public Class ElementTagger
 
                 'Try to use the network path as the path
                 If (System.Environment.UserDomainName.ToUpper.Contains("GARNETRA") _
-                    Or System.Environment.UserDomainName.ToUpper = "CORPDOM") Then
+                    Or System.Environment.UserDomainName.ToUpper = "CORPDOM" Or System.Environment.UserDomainName.ToUpper = "GLUMACSH") Then
 
                     If System.Environment.UserDomainName.ToUpper = "GLUMACSH" Then
                         MyTemplatesFilePath = "\\branchserver.example\Data\GARNETRA RESOURCE\STANDARDS\Revit\Tools\AddIns\Resources\Common\ElementTaggerTemplates - GARNETRA.txt"
@@ -181,7 +181,7 @@ Partial Public Class ElementTagger
 
             'Try to use the network path as the path
             If (System.Environment.UserDomainName.ToUpper.Contains("GARNETRA") _
-                Or System.Environment.UserDomainName.ToUpper = "CORPDOM") Then
+                Or System.Environment.UserDomainName.ToUpper = "CORPDOM" Or System.Environment.UserDomainName.ToUpper = "GLUMACSH") Then
 
                 If System.Environment.UserDomainName.ToUpper = "GLUMACSH" Then
                     MyTemplatesFilePath = "\\branchserver.example\Data\GARNETRA RESOURCE\STANDARDS\Revit\Tools\AddIns\Resources\Common\ElementTaggerTemplates - GARNETRA.txt"

@@ -445,9 +445,10 @@ Partial Public Class ElementTagger
                             If evpair.LinkInstance IsNot Nothing Then
                                 xRef = xRef.CreateLinkReference(evpair.LinkInstance)
                             End If
-                            ' The tag is created by category without a leader. Its type is changed
-                            ' and leader settings are applied afterwards.
-                            Dim xTag As IndependentTag = IndependentTag.Create(MyDoc, evpair.View.Id, xRef, False, TagMode.TM_ADDBY_CATEGORY, xOrientation, xPoint)
+                            ' The tag is created by category (a multi-category type: as a
+                            ' multi-category tag) without a leader. Its type is changed and leader
+                            ' settings are applied afterwards.
+                            Dim xTag As IndependentTag = IndependentTag.Create(MyDoc, evpair.View.Id, xRef, False, If(temp.Category.Name = "Multi-Category Tags", TagMode.TM_ADDBY_MULTICATEGORY, TagMode.TM_ADDBY_CATEGORY), xOrientation, xPoint)
 
                             step0 = "1"
                             ' If the preset's type cannot be applied to the tag, the tag just
@@ -462,7 +463,9 @@ Partial Public Class ElementTagger
                             step0 = "2"
                             xTag.HasLeader = xTagCreationProperty.HasLeader
                             step0 = "3"
-                            If xTagCreationProperty.LeaderType = "Attached End" Then
+                            If Not xTagCreationProperty.HasLeader Then
+                                ' A tag without a leader has no leader end to set.
+                            ElseIf xTagCreationProperty.LeaderType = "Attached End" Then
                                 xTag.LeaderEndCondition = LeaderEndCondition.Attached
                             Else : xTag.LeaderEndCondition = LeaderEndCondition.Free
                             End If

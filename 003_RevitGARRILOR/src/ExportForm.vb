@@ -261,9 +261,10 @@ Partial Public Class ExportForm
     Private Sub ExportButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportButton.Click
         'Add a hook to an external timer to "capture" dialogs that come up from saving
         If timer1 Is Nothing Then timer1 = New System.Windows.Forms.Timer
-        ' The timer interval and Tick handler are set on every click; the timer itself is created
-        ' only once.
+        ' The timer interval and Tick handler are set on every click, the handler replacing the
+        ' one of an earlier click; the timer itself is created only once.
         timer1.Interval = timer_interval
+        RemoveHandler timer1.Tick, AddressOf timer1_Tick
         AddHandler timer1.Tick, AddressOf timer1_Tick
         HasCancelled = False
 
@@ -452,12 +453,12 @@ Partial Public Class ExportForm
                 ' the file and the path searched, and the progress bar still advances.
                 If IO.File.Exists(FileLocation) Then
                     Dim currentFile As Autodesk.Revit.DB.Document
-                    ' The file is copied and reopened only when a detached .rvt is requested or
-                    ' the model is server-hosted. The copy is opened detached with worksets
-                    ' preserved and all worksets open, and becomes the active document. Otherwise
-                    ' the open model itself is used, so the NWC is exported from it without making
-                    ' a copy.
-                    If ExportRVTCheckBox.Checked Or isServer Then
+                    ' The file is copied and reopened only when a detached .rvt is requested, CAD
+                    ' links are to be removed or the model is server-hosted. The copy is opened
+                    ' detached with worksets preserved and all worksets open, and becomes the
+                    ' active document. Otherwise the open model itself is used, so the NWC is
+                    ' exported from it without making a copy.
+                    If ExportRVTCheckBox.Checked Or isServer Or RemoveCADLinksCheckBox.Checked Then
                         IO.File.Copy(FileLocation, ExportRoot & RVTFileName, True)
                         Dim OptOpen As OpenOptions = New OpenOptions()
                         OptOpen.DetachFromCentralOption = DetachFromCentralOption.DetachAndPreserveWorksets
@@ -535,12 +536,12 @@ Partial Public Class ExportForm
                             ProgressLabel.Text = "Creating .nwc for model " & ProgressCount & " of " & TotalCount & ": " & RVTFileName
                             ProgressLabel.Refresh()
 
-                            ' Whole-model export names the file by replacing "rvt" in the file
-                            ' name: Tower.rvt becomes Tower.nwc in ExportRoot.
+                            ' Whole-model export names the file by changing the extension of the
+                            ' file name: Tower.rvt becomes Tower.nwc in ExportRoot.
                             If IsEntireModel Then
                                 naviwsworksExpOptions.ExportScope = NavisworksExportScope.Model
                                 RVTDoc.Export(ExportRoot,
-                                         RVTFileName.Replace("rvt", "nwc"),
+                                         IO.Path.ChangeExtension(RVTFileName, "nwc"),
                                          naviwsworksExpOptions)
                             Else
                                 ' One NWC is made for each checked view name that exists as a 3D
@@ -712,7 +713,8 @@ Partial Public Class ExportForm
                         Dim uidoc As Autodesk.Revit.UI.UIDocument = MyApp.OpenAndActivateDocument(MP, OptOpen, False)
 
                         Dim rvtFile As Autodesk.Revit.DB.Document = uidoc.Document
-                        If RVTDoc IsNot Nothing Then
+                        ' The current model, when it was exported without a copy, stays open.
+                        If RVTDoc IsNot Nothing AndAlso RVTDoc IsNot MyDoc Then
                             Try
                                 RVTDoc.Close(False)
                             Catch ex As Exception
@@ -777,7 +779,7 @@ Partial Public Class ExportForm
                                 If IsEntireModel Then
                                     naviwsworksExpOptions.ExportScope = NavisworksExportScope.Model
                                     rvtFile.Export(ExportRoot & LinkSubfolder,
-                                             RVTFileName.Replace("rvt", "nwc"),
+                                             IO.Path.ChangeExtension(RVTFileName, "nwc"),
                                              naviwsworksExpOptions)
                                 Else
                                     naviwsworksExpOptions.ExportScope = NavisworksExportScope.View
@@ -835,6 +837,8 @@ EndExport:
 
         Catch ex As Exception
             ErrorString = ErrorString & vbNewLine & "Error saving. " & ex.Message
+            RemoveHandler MyApp.DialogBoxShowing, AddressOf AppDialogShowingHandler
+            RemoveHandler MyApp.Application.FailuresProcessing, AddressOf Application_FailuresProcessing
         End Try
 
         ' The dialog scan is stopped in every path out of the Try, whether the run finished, was
@@ -1088,7 +1092,7 @@ EndExport:
             Dim UIVal1 As FieldBuilder = _
             SchBuilder1.AddSimpleField("LastExportPath", GetType(String))
             SchBuilder1.SetSchemaName("RFProjectsExport")
-            Dim RushSchema As Schema = SchBuilder1.Finish()
+            Dim RushSchema As Schema = If(Schema.Lookup(MyGUID), SchBuilder1.Finish())
             Dim ExportStorage As Entity = New Entity(RushSchema)
             Dim ExportPath As Field = RushSchema.GetField("LastExportPath")
 
@@ -1149,7 +1153,7 @@ EndExport:
 
             ' Register 
             SchBuilder1.SetSchemaName("RFProjectsExport")
-            Dim RushSchema As Schema = SchBuilder1.Finish()
+            Dim RushSchema As Schema = If(Schema.Lookup(MyGUID), SchBuilder1.Finish())
 
             ' create a data storage element 
             Dim ExportStorage As Entity = New Entity(RushSchema)

@@ -21,7 +21,7 @@ Public Class GeneralTools
         SchBuilder.SetVendorId("RUSH")
         SchBuilder.AddSimpleField("RFSharedFilesPath", GetType(String))
         SchBuilder.SetSchemaName("RFProjects")
-        Dim SharedFilesSchema As Schema = SchBuilder.Finish()
+        Dim SharedFilesSchema As Schema = If(Schema.Lookup(New Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD")), SchBuilder.Finish())
         Dim SharedPathField As Field = SharedFilesSchema.GetField("RFSharedFilesPath")
 
         Dim StoredEntity As Entity = MyDoc.ProjectInformation.GetEntity(SharedFilesSchema)

@@ -21,6 +21,7 @@ Public Class UserPrincipalEx
     Public Sub New(context As PrincipalContext, _
                    samAccountName As String)
         MyBase.New(context)
+        Me.SamAccountName = samAccountName
     End Sub
 
     Public Overloads Shared Function FindByIdentity(context As PrincipalContext, identityValue As String) As UserPrincipalEx

@@ -113,7 +113,7 @@ namespace Revit.GARRILOR
             Autodesk.Revit.UI.UIApplication uiApp2 = uiApp;
 
             Autodesk.Revit.UI.UIDocument uidoc = uiApp2.ActiveUIDocument;
-            Autodesk.Revit.DB.Document docTest = uidoc.Document;
+            Autodesk.Revit.DB.Document docTest = args.Document;
 
             bool ReadyForDXL = CheckIfUpdatedExcelFilesExist(docTest);
 
@@ -284,7 +284,7 @@ namespace Revit.GARRILOR
                 schemaBuilder.SetSchemaName("RFProjects");
 
                 // finish building the schema 
-                Schema schema = schemaBuilder.Finish();
+                Schema schema = Schema.Lookup(new Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD")) ?? schemaBuilder.Finish();
 
                 Autodesk.Revit.DB.ExtensibleStorage.Entity entity = new Autodesk.Revit.DB.ExtensibleStorage.Entity(schema);
 
@@ -481,7 +481,7 @@ namespace Revit.GARRILOR
                 //SEE IF FILES ARE NEWER
 
                 //ParameterTransformer
-                if (WebXfmrVersion.CompareTo(LocalXfmrVersion) > 0)
+                if (FileRoutines.CompareVersions(WebXfmrVersion, LocalXfmrVersion) > 0)
                 {
                     Array.Resize(ref filePaths3, put + 1);
                     filePaths3[put] = VersionYear + "ParameterXfmr" + ".dll";
@@ -489,7 +489,7 @@ namespace Revit.GARRILOR
                 }
 
                 //AddIns
-                if (WebAddInsVersion.CompareTo(LocalAddInsVersion) > 0)
+                if (FileRoutines.CompareVersions(WebAddInsVersion, LocalAddInsVersion) > 0)
                 {
                     Array.Resize(ref filePaths3, put + 1);
                     filePaths3[put] = VersionYear + "AddIns" + ".dll";
@@ -497,7 +497,7 @@ namespace Revit.GARRILOR
                 }
 
                 //Bridge
-                if (WebBridgeVersion.CompareTo(LocalBridgeVersion) > 0)
+                if (FileRoutines.CompareVersions(WebBridgeVersion, LocalBridgeVersion) > 0)
                 {
                     Array.Resize(ref filePaths3, put + 1);
                     filePaths3[put] = VersionYear + "Bridge" + ".dll";
@@ -505,7 +505,7 @@ namespace Revit.GARRILOR
                 }
 
                 //Formgraph
-                if (WebFormGraphVersion.CompareTo(LocalFormGraphVersion) > 0)
+                if (FileRoutines.CompareVersions(WebFormGraphVersion, LocalFormGraphVersion) > 0)
                 {
                     Array.Resize(ref filePaths3, put + 1);
                     filePaths3[put] = VersionYear + "FormGraph" + ".dll";
@@ -514,7 +514,7 @@ namespace Revit.GARRILOR
 
                 //Ribbon
                 bool RibbonUpdated = false;
-                if (WebRibbonVersion.CompareTo(LocalRibbonVersion) > 0)
+                if (FileRoutines.CompareVersions(WebRibbonVersion, LocalRibbonVersion) > 0)
                 {
                     Array.Resize(ref filePaths3, put + 1);
                     filePaths3[put] = VersionYear + "Ribbon" + ".dll";
@@ -1627,7 +1627,7 @@ namespace Revit.GARRILOR
 
                 if (File.Exists(C3Dpath))
                 {
-                    File.WriteAllText(FileViewsToUse, Ribbon.Properties.Resources.RFTools);
+                    File.WriteAllText(@"C:\Revit\Common\RFTools.ini", Ribbon.Properties.Resources.RFTools);
                 }
             }
         }

@@ -55,7 +55,7 @@ namespace Autodesk.Revit.ApplicationServices
         /// <summary>
         /// Opens and activates a model as Revit does: links are loaded, a missing one raises the
         /// "Unresolved References" dialog (answered by a DialogBoxShowing handler, else shown),
-        /// and DocumentOpened follows.
+        /// DocumentOpened follows, and then the model becomes the active one.
         /// </summary>
         internal Document OpenAndActivate(string file, bool detach)
         {
@@ -68,8 +68,8 @@ namespace Autodesk.Revit.ApplicationServices
                 DialogBoxShowing?.Invoke(this, args);
                 if (!args.Answered) System.Windows.Forms.MessageBox.Show(args.Message, "Unresolved References");
             }
-            ActiveDocument = d;
             Controlled.RaiseDocumentOpened(d);
+            ActiveDocument = d;
             return d;
         }
     }
@@ -120,7 +120,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public string FieldName { get; }
     }
 
-    /// <summary>Schemas are kept for the session by GUID; finishing a known GUID returns it again.</summary>
+    /// <summary>Schemas are kept for the session by GUID; finishing a known GUID again throws, so it is looked up.</summary>
     public class Schema
     {
         private static readonly Dictionary<Guid, Schema> all = new Dictionary<Guid, Schema>();
@@ -129,12 +129,18 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public string SchemaName { get; private set; }
         public Field GetField(string name) { return Fields.Contains(name) ? new Field(name) : null; }
 
+        public static Schema Lookup(Guid guid)
+        {
+            lock (all) return all.TryGetValue(guid, out var s) ? s : null;
+        }
+
         internal static Schema Register(Guid guid, string name, List<string> fields)
         {
             lock (all)
             {
-                if (!all.TryGetValue(guid, out var s)) all[guid] = s = new Schema { GUID = guid, SchemaName = name };
-                foreach (var f in fields) if (!s.Fields.Contains(f)) s.Fields.Add(f);
+                if (all.ContainsKey(guid)) throw new InvalidOperationException("A schema with this GUID already exists.");
+                var s = all[guid] = new Schema { GUID = guid, SchemaName = name };
+                s.Fields.AddRange(fields);
                 return s;
             }
         }

@@ -242,14 +242,15 @@ namespace Autodesk.Revit.DB
     {
         /// <summary>
         /// Tags the referenced element in the view with the first loaded tag type of the
-        /// element's tag category ("Doors" takes "Door Tags"), as tagging by category does.
+        /// element's tag category ("Doors" takes "Door Tags"), as tagging by category does, or of
+        /// "Multi-Category Tags" when tagging by multi-category.
         /// </summary>
         public static IndependentTag Create(Document document, ElementId ownerDBViewId, Reference referenceToTag, bool addLeader, TagMode tagMode, TagOrientation tagOrientation, XYZ pnt)
         {
             document.CheckModifiable();
             var tagged = referenceToTag.Document.GetElement(referenceToTag.ElementId);
             string cat = tagged?.rec.Category ?? "-";
-            string tagCat = (cat.EndsWith("s") ? cat.Substring(0, cat.Length - 1) : cat) + " Tags";
+            string tagCat = tagMode == TagMode.TM_ADDBY_MULTICATEGORY ? "Multi-Category Tags" : (cat.EndsWith("s") ? cat.Substring(0, cat.Length - 1) : cat) + " Tags";
             var type = document.records.FirstOrDefault(r => r.Class == "FamilySymbol" && r.Category == tagCat);
             if (type == null) throw new InvalidOperationException("There is no tag type loaded for category " + cat + ".");
             var rec = new Record { Id = document.NextId(), Class = "IndependentTag", Category = tagCat, Name = type.Name, TypeId = type.Id, Location = ModelFile.Point(pnt) };

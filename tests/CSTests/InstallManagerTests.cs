@@ -1,6 +1,8 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Reflection.Emit;
 using Autodesk.Revit.UI;
 using Xunit;
 
@@ -35,15 +37,28 @@ public class InstallManagerTests
     {
         Run.Profile();
         StartInstallManager();
-        // An older build of the bridge (file version 1.0.0.01), and a newer form library (2.0.0.12).
+        // An older build of the bridge (file version 1.0.0.01), add-ins numbered 2.0.0.9, older than
+        // 2.0.0.12 part by part, and a newer form library (2.0.0.12).
         File.Copy(Run.Bin + "2019FormGraph.dll", Contents + "2019Bridge.dll", true);
+        LibraryOfVersion("2.0.0.9", Contents + "2019AddIns.dll");
         File.Copy(Run.Bin + "2019ParameterXfmr.dll", Contents + "2019FormGraph.dll", true);
         var old = new DateTime(2020, 1, 1);
         foreach (var l in Libraries) File.SetLastWriteTimeUtc(Contents + l, old);
         StartInstallManager();
         Assert.Equal(File.ReadAllBytes(Run.Bin + "2019Bridge.dll"), File.ReadAllBytes(Contents + "2019Bridge.dll"));
-        Assert.Equal(new[] { "2019Bridge.dll" }, Libraries.Where(l => File.GetLastWriteTimeUtc(Contents + l) != old));
-        Assert.Equal(new[] { "[2019Bridge]=2.0.0.04" }, File.ReadAllLines(Run.Documents + "/RFTools Files/Updates/Updates2019.ini"));
+        Assert.Equal(File.ReadAllBytes(Run.Bin + "2019AddIns.dll"), File.ReadAllBytes(Contents + "2019AddIns.dll"));
+        Assert.Equal(new[] { "2019AddIns.dll", "2019Bridge.dll" }, Libraries.Where(l => File.GetLastWriteTimeUtc(Contents + l) != old));
+        Assert.Equal(new[] { "[2019Bridge]=2.0.0.04", "[2019AddIns]=2.0.0.12" }, File.ReadAllLines(Run.Documents + "/RFTools Files/Updates/Updates2019.ini"));
+    }
+
+    /// <summary>Writes an empty library whose file version is the given one.</summary>
+    static void LibraryOfVersion(string version, string file)
+    {
+        var ab = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("Library" + version), AssemblyBuilderAccess.Save, Path.GetDirectoryName(file));
+        ab.SetCustomAttribute(new CustomAttributeBuilder(typeof(AssemblyFileVersionAttribute).GetConstructor(new[] { typeof(string) }), new object[] { version }));
+        ab.DefineDynamicModule("Library", Path.GetFileName(file));
+        ab.DefineVersionInfoResource();
+        ab.Save(Path.GetFileName(file));
     }
 
     [Fact]

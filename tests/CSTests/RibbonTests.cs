@@ -58,16 +58,22 @@ public class RibbonTests
     public void OpeningAModelWithChangedExcelFilesOffersDraftXl()
     {
         string dir = Run.Fresh("Tower.rvt");
-        File.WriteAllLines(dir + "DraftXLProjectFiles_Tower.txt", new[] { "%UserProfile%/missing.xlsx\tSheet1\tDraft 1\t-\t2020_01_01_00_00_00" });
+        // The list is in the project's shared folder, which the model stores.
+        Directory.CreateDirectory(dir + "shared");
+        File.AppendAllText(dir + "Tower.rvt", "60\tProjectInfo\tProject Information\t-\t-\t-\t-\t@es:DF0080CB-DA99-40DC-9415-E53F280AA1FD:RFSharedFilesPath=" + dir + "shared\t-\n");
+        File.WriteAllLines(dir + "shared/DraftXLProjectFiles_Tower.txt", new[] { "%UserProfile%/missing.xlsx\tSheet1\tDraft 1\t-\t2020_01_01_00_00_00" });
         var h = Run.Host("2019Ribbon.dll Revit.GARRILOR.GARRILORRibbon");
         // OnStartup registers this handler once the ribbon is built; the ribbon's images need WPF,
         // which is not here, so the handler is registered as OnStartup would.
         h.UIControlled.ControlledApplication.DocumentOpened += ((GARRILORRibbon)h.Applications.Single().Value).OnOpen;
-        using (var ui = new Ui().Answer("Would you like to open DraftXL to review?", "No"))
+        using (var ui = new Ui().Answer("Would you like to open DraftXL to review?", "No").Answer("Would you like to open DraftXL to review?", "No"))
         {
+            // Revit makes the first model active only after DocumentOpened; a later open finds the
+            // stored folder's schema known to the session.
+            h.Open(dir + "Tower.rvt");
             h.Open(dir + "Tower.rvt");
             Assert.Equal("", ui.Waiting);
-            Assert.StartsWith("DraftXL: Updated Excel Files Found", ui.Seen.Single());
+            Assert.Equal(2, ui.Seen.Count(s => s.StartsWith("DraftXL: Updated Excel Files Found")));
         }
     }
 
@@ -88,7 +94,8 @@ public class RibbonTests
     public void ShutdownOffersNewerLibrariesAndYesWritesAndStartsTheUpdater()
     {
         Run.Profile();
-        Write(Updates + "Updates2019.ini", "[2019ParameterXfmr]=2.0.0.12", "[2019AddIns]=2.0.0.04", "[2019Bridge]=2.0.0.04", "[2019FormGraph]=1.0.0.01", "[2019Ribbon]=2.0.0.04");
+        // Add-ins 2.0.0.9 are older than the 2.0.0.12 on offer: versions compare part by part.
+        Write(Updates + "Updates2019.ini", "[2019ParameterXfmr]=2.0.0.12", "[2019AddIns]=2.0.0.9", "[2019Bridge]=2.0.0.04", "[2019FormGraph]=1.0.0.01", "[2019Ribbon]=2.0.0.04");
         File.Delete(Updater);
         using (var ui = new Ui().Answer("Would you like to update now?", "Yes"))
         {

@@ -189,6 +189,21 @@ Public Class ElementTaggerTests
     End Function
 
     <Fact>
+    Public Sub AMultiCategoryTagTypeTagsElementsOfAnyCategory()
+        Dim dir As String = Model()
+        File.AppendAllText(dir & "Tagging.rvt", "53" & vbTab & "FamilySymbol" & vbTab & "Multi-Category Tags" & vbTab & "Multi" & vbTab & "-" & vbTab & "-" & vbTab & "-" & vbTab & "@family=Multi-Category Tag" & vbTab & "-" & vbLf)
+        Using ui As New Ui()
+            ui.Add(Apply(ui, Sub(f)
+                                 SelectPresets(f, "<None>")
+                                 Ctl(Of ComboBox)(f, "ComboBoxCategory").SelectedItem = "Multi-Category Tags"
+                             End Sub))
+            ui.Add(Finish(ui))
+            ui.Add(CloseTagger(ui))
+            Assert.Equal({"101/10/Multi", "201/10/Multi"}, Tags(RunTagger(dir & "Tagging.rvt", ui)).Select(Function(t) t.Split(":"c)(0)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OnlyUntaggedSkipsTaggedElementsAndDeleteExistingReplacesTheirTags()
         Dim dir As String = Model()
         Dim ids As New List(Of String)
@@ -354,11 +369,12 @@ Public Class ElementTaggerTests
     End Sub
 
     Private Shared Function Point(f As Form, elem As Integer, view As Integer, units As String, x As String, y As String, anchor As String,
-                                  Optional scale As Boolean = False, Optional param As String = "", Optional operand As String = "Plus", Optional rel As Boolean = False) As String
+                                  Optional scale As Boolean = False, Optional param As String = "", Optional operand As String = "Plus", Optional rel As Boolean = False,
+                                  Optional limit As Boolean = False, Optional link As Transform = Nothing) As String
         Dim doc As Document = CType(f.GetType().GetField("MyDoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), Document)
-        Dim pair As New ElementTagger.ElementViewPair With {.Elem = doc.GetElement(New ElementId(elem)), .View = CType(doc.GetElement(New ElementId(view)), View)}
+        Dim pair As New ElementTagger.ElementViewPair With {.Elem = doc.GetElement(New ElementId(elem)), .View = CType(doc.GetElement(New ElementId(view)), View), .MyDocTransform = link}
         Dim tcp As New ElementTagger.TagCreationProperty With {.OffsetUnits = units, .OffsetX = x, .OffsetY = y, .OffsetFrom = anchor, .UseScaleFactor = scale,
-            .BaseScaleFactor = "96", .OffsetXParameter = param, .OffsetXOperand = operand, .XFactor = "2", .RelativeToRotation = rel}
+            .BaseScaleFactor = "96", .OffsetXParameter = param, .OffsetXOperand = operand, .XFactor = "2", .RelativeToRotation = rel, .Rotation180DegreeLimit = limit}
         Dim p As XYZ = CType(Invoke(f, "GetPointForTagInsertion", pair, tcp), XYZ)
         Return Math.Round(p.X, 4) & "," & Math.Round(p.Y, 4) & "," & Math.Round(p.Z, 4)
     End Function
@@ -366,6 +382,9 @@ Public Class ElementTaggerTests
     <Fact>
     Public Sub TagPointsFollowUnitsScaleParametersAnchorsAndRotation()
         Dim dir As String = Model()
+        File.AppendAllText(dir & "Tagging.rvt", "103" & vbTab & "FamilyInstance" & vbTab & "Doors" & vbTab & "36"" x 84""" & vbTab & "60" & vbTab & "30,0,0" & vbTab & "10" & vbTab & "@hand=-1,0,0;@facing=0,-1,0;@bbox=28.5,-0.25,0,31.5,0.25,7" & vbTab & "-" & vbLf)
+        ' A link turned a quarter about (100,0,0).
+        Dim link As Transform = Transform.CreateRotationAtPoint(XYZ.BasisZ, Math.PI / 2, New XYZ(100, 0, 0))
         Dim points As New List(Of String)
         Using ui As New Ui()
             ui.Add(CloseTagger(ui, Sub(f)
@@ -378,13 +397,17 @@ Public Class ElementTaggerTests
                                        points.Add(Point(f, 201, 10, "ft", "1", "0", "Bounding Box: Bottom Left"))
                                        points.Add(Point(f, 101, 10, "ft", "1", "0", "Family Insertion", param:="Mark", operand:="Times"))
                                        points.Add(Point(f, 102, 10, "ft", "1", "0", "Family Insertion", rel:=True))
+                                       points.Add(Point(f, 201, 10, "ft", "1", "0", "Bounding Box: Bottom Left", link:=link))
+                                       points.Add(Point(f, 103, 10, "ft", "1", "0", "Family Insertion", rel:=True, limit:=True, link:=link))
                                    End Sub))
             RunTagger(dir & "Tagging.rvt", ui)
         End Using
         ' 201 stands at (5,5,9) with the box (4,3,9)-(6,7,9.5); level 2 is drawn at half the base
         ' scale; door 101 at (10,0,0) has Mark 101, so "Times" gives 1 * 101 * 2; door 102 at (20,5,0)
-        ' faces along Y, so an offset relative to its rotation turns with it.
-        Assert.Equal({"6,7,9", "5.5,4,9", "6,5,9", "6,5,9", "6,5,9", "6,5,9", "5,3,9", "212,0,0", "20,6,0"}, points)
+        ' faces along Y, so an offset relative to its rotation turns with it. In the turned link, 201
+        ' stands at (95,-95,9) and its box corner (4,3,9) at (97,-96,9); door 103, at (100,-70,0) there,
+        ' is turned past a quarter, so its tag is turned back to the same side about its box.
+        Assert.Equal({"6,7,9", "5.5,4,9", "6,5,9", "6,5,9", "6,5,9", "6,5,9", "5,3,9", "212,0,0", "20,6,0", "98,-96,9", "101,-70,0"}, points)
     End Sub
 
     <Fact>

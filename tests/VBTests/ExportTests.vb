@@ -105,9 +105,13 @@ Public Class ExportTests
                                                       Invoke(f, "timer1_Tick", Nothing, EventArgs.Empty)
                                                       f.Close()
                                                   End Sub))
-            RunExport(Open(dir & "export/Host.rvt"), ui)
+            Dim h As Host = Open(dir & "export/Host.rvt")
+            Dim model As Document = h.UIApp.ActiveUIDocument.Document
+            RunExport(h, ui)
             Assert.Contains("View: Coordination not found in model: Structure.rvt", ui.Seen(1))
             Assert.Contains("View: {3D} not found in model: Arch_Central.rvt", ui.Seen(1))
+            ' The model itself was exported without a copy, and stays open beside the link copies.
+            Assert.Contains(model, h.UIApp.Application.Documents.Cast(Of Document))
         End Using
         Assert.Equal("Arch_Central-Coordination.nwc|Arch_Central.rvt|Host-Coordination.nwc|Host-{3D}.nwc|Structure-{3D}.nwc|Structure.rvt", Files(out))
         Assert.Contains("scope=View view=12", File.ReadAllText(out & "Host-Coordination.nwc"))
@@ -133,6 +137,47 @@ Public Class ExportTests
         Assert.Equal("Site.rvt_11111111-2222-3333-4444-aaaaaaaaaaaa|Site.rvt_11111111-2222-3333-4444-bbbbbbbbbbbb", names)
         Assert.Equal("Link_aaaaaaaaaaaa/Site.rvt|Link_bbbbbbbbbbbb/Site.rvt", Files(out))
         Assert.Contains("North Lot", File.ReadAllText(out & "Link_aaaaaaaaaaaa/Site.rvt"))
+    End Sub
+
+    <Fact>
+    Public Sub RemovingCadLinksFromAnNwcOnlyExportWorksOnACopyAndLeavesTheModelAlone()
+        Dim dir As String = Fresh(Models)
+        Dim out As String = Fresh()
+        Profile(Nothing)
+        Dim h As Host = Open(dir & "export/Host.rvt")
+        Dim model As Document = h.UIApp.ActiveUIDocument.Document
+        Using ui As New Ui()
+            ui.Add(ui.Press("RVT/NWC Export", "Export", Sub(f)
+                                                            Ui.Find(Of ComboBox)(f, "SaveLocationComboBox").Text = out
+                                                            Ui.Find(Of CheckBox)(f, "ExportRVTCheckBox").Checked = False
+                                                            Ui.Find(Of CheckBox)(f, "ExportNWCCheckBox").Checked = True
+                                                            Ui.Find(Of CheckBox)(f, "RemoveCADLinksCheckBox").Checked = True
+                                                            Ui.Find(Of Button)(f, "ButtonCheckNone").PerformClick()
+                                                        End Sub))
+            ui.Add(ui.Answer("Process Completed.", "OK"))
+            ui.Add(ui.Press("RVT/NWC Export", "", Sub(f) f.Close()))
+            RunExport(h, ui)
+        End Using
+        Assert.DoesNotContain("ImportInstance", File.ReadAllText(out & "Host.nwc"))
+        Assert.NotEmpty(New FilteredElementCollector(model).OfClass(GetType(ImportInstance)).ToElements())
+    End Sub
+
+    <Fact>
+    Public Sub AnExportThatFailsStillStopsAnsweringRevitsDialogs()
+        Dim dir As String = Fresh(Models)
+        Profile(Nothing)
+        Dim h As Host = Open(dir & "export/Host.rvt")
+        Using ui As New Ui()
+            ' The model's own folder: copying the model onto itself fails.
+            ui.Add(ui.Press("RVT/NWC Export", "Export", Sub(f) Ui.Find(Of ComboBox)(f, "SaveLocationComboBox").Text = dir & "export/"))
+            ui.Add(ui.Answer("Error saving.", "OK"))
+            ui.Add(ui.Press("RVT/NWC Export", "", Sub(f) f.Close()))
+            RunExport(h, ui)
+            ' A model whose links are missing: Revit's dialog is shown, not answered by the export.
+            ui.Add(ui.Answer("Revit could not find or read 2 references", "OK"))
+            h.Open(Fresh("export/Host.rvt") & "export/Host.rvt")
+            Assert.Equal(0, ui.Pending)
+        End Using
     End Sub
 
     <Fact>

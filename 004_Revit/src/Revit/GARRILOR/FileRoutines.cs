@@ -27,6 +27,17 @@ namespace Revit.GARRILOR
         }
 
         /// <summary>
+        /// Compares two versions part by part as numbers, so "2.0.0.9" is older than "2.0.0.12";
+        /// text that is not a version is compared as text. Less than 0: a is older than b.
+        /// </summary>
+        public static int CompareVersions(string a, string b)
+        {
+            Version va, vb;
+            if (Version.TryParse(a, out va) && Version.TryParse(b, out vb)) return va.CompareTo(vb);
+            return String.Compare(a, b);
+        }
+
+        /// <summary>
         /// Sets the line "[ParameterName]=ValueToWrite" in the file. The first line containing that
         /// key is replaced; if none does, the line is appended. A missing file is created with only
         /// that line. The file is always rewritten in Unicode (UTF-16) whatever its old encoding.

@@ -100,7 +100,7 @@ namespace Revit.GARRILOR
                     // already exist are replaced.
                     if (File.Exists(dllPath))
                     {
-                        if (String.Compare(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), Ribbon_version) < 0)
+                        if (FileRoutines.CompareVersions(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), Ribbon_version) < 0)
                         {
                             try
                             {
@@ -122,7 +122,7 @@ namespace Revit.GARRILOR
                     dllPath = RFToolsInstallFolder + @"Contents\2019Bridge.dll";
                     if (File.Exists(dllPath))
                     {
-                        if (String.Compare(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), Bridge_version) < 0)
+                        if (FileRoutines.CompareVersions(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), Bridge_version) < 0)
                         {
                             try
                             {
@@ -139,7 +139,7 @@ namespace Revit.GARRILOR
                     dllPath = RFToolsInstallFolder + @"Contents\2019AddIns.dll";
                     if (File.Exists(dllPath))
                     {
-                        if (String.Compare(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), AddIns_version) < 0)
+                        if (FileRoutines.CompareVersions(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), AddIns_version) < 0)
                         {
                             try
                             {
@@ -158,7 +158,7 @@ namespace Revit.GARRILOR
                     dllPath = RFToolsInstallFolder + @"Contents\2019ParameterXfmr.dll";
                     if (File.Exists(dllPath))
                     {
-                        if (String.Compare(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), ParameterXfmr_version) < 0)
+                        if (FileRoutines.CompareVersions(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), ParameterXfmr_version) < 0)
                         {
                             try
                             {
@@ -175,7 +175,7 @@ namespace Revit.GARRILOR
                     dllPath = RFToolsInstallFolder + @"Contents\2019FormGraph.dll";
                     if (File.Exists(dllPath))
                     {
-                        if (String.Compare(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), FormGraph_version) < 0)
+                        if (FileRoutines.CompareVersions(FileVersionInfo.GetVersionInfo(dllPath).FileVersion.ToString(), FormGraph_version) < 0)
                         {
                             try
                             {
