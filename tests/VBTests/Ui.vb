@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Answers the program's windows the way a user would. A WinForms timer on the test's own thread
-''' looks at the open forms; the first step still waiting acts on the form it is meant for and
-''' returns True, and the next step waits for its form. Each action is posted to the form, so a
+''' looks at the open forms; the first step still waiting acts on the form it is meant for, once no
+''' dialog opened after it is still running, and returns True, and the next step waits for its
+''' form. Each action is posted to the form, so a
 ''' click that opens another modal window leaves the timer free to answer that one too. A step
 ''' that waits a minute for its form gives up: from then on every open form is closed, and the
 ''' test fails naming that step.
@@ -32,7 +33,8 @@ Public Class Ui
     End Property
 
     Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
-        Dim open As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
+        Dim all As List(Of Form) = Application.OpenForms.Cast(Of Form).ToList()
+        Dim open As List(Of Form) = all.Where(Function(f) f.Visible).ToList()
         For Each f As Form In open
             If GaveUp <> "" Then
                 f.BeginInvoke(New Action(AddressOf f.Close))
@@ -44,7 +46,7 @@ Public Class Ui
                 f.BeginInvoke(New Action(AddressOf f.Close))
                 Exit Sub
             End If
-            If Steps.Peek()(f) Then
+            If Not all.Skip(all.IndexOf(f) + 1).Any(Function(g) g.Modal) AndAlso Steps.Peek()(f) Then
                 Steps.Dequeue()
                 Done += 1
                 LastStep = Date.Now
