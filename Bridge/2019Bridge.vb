@@ -362,7 +362,7 @@ Public Class UpdateCreateViewsAndSheets : Implements IExternalCommand
         End If
 
         Dim VBclassName As String = "Revit.GARRILOR.CreateViewsAndSheets"
-        Dim dllLocation As String = GetType(UpdateOtherTool2).Assembly.Location.Replace("2019Bridge.dll", "2019Addins.dll")
+        Dim dllLocation As String = GetType(UpdateCreateViewsAndSheets).Assembly.Location.Replace("2019Bridge.dll", "2019Addins.dll")
         Dim dllLoc As String
         Dim comR As New CommonRoutines
         dllLoc = comR.GetNetworkPathForDll("2019Addins.dll")

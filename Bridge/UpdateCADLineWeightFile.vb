@@ -19,7 +19,7 @@ Public Class UpdateCADLineWeightFile
 
 		Dim ClassName As String = "Revit.GARRILOR.CADLineWeightFile"
 
-		Dim UpdaterPath As String = GetType(UpdateOtherTool2).Assembly.Location.Replace("2019Bridge.dll", "2019Addins.dll")
+		Dim UpdaterPath As String = GetType(UpdateCADLineWeightFile).Assembly.Location.Replace("2019Bridge.dll", "2019Addins.dll")
 
 		Dim NetworkDLLPath As String
 		Dim cr As New CommonRoutines()
