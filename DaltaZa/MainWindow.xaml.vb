@@ -180,27 +180,27 @@ tryFilesAgain:
         ReDim Preserve FilesToUpdate(0)
         Dim UpdateCount As Integer = 0
         If CompareVersions(WebVersion_ParameterXfmr, CurrentVersion_ParameterXfmr) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
-            ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
+            ReDim Preserve FilesToUpdate(UpdateCount)
             FilesToUpdate(UpdateCount) = VersionYear & "ParameterXfmr.dll"
             UpdateCount += 1
         End If
         If CompareVersions(WebVersion_AddIns, CurrentVersion_AddIns) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
-            ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
+            ReDim Preserve FilesToUpdate(UpdateCount)
             FilesToUpdate(UpdateCount) = VersionYear & "AddIns.dll"
             UpdateCount += 1
         End If
         If CompareVersions(WebVersion_Bridge, CurrentVersion_Bridge) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
-            ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
+            ReDim Preserve FilesToUpdate(UpdateCount)
             FilesToUpdate(UpdateCount) = VersionYear & "Bridge.dll"
             UpdateCount += 1
         End If
         If CompareVersions(WebVersion_FormGraph, CurrentVersion_FormGraph) > 0 Or PerformForceUpdate Or PerformWindowsUpdate Then
-            ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
+            ReDim Preserve FilesToUpdate(UpdateCount)
             FilesToUpdate(UpdateCount) = VersionYear & "FormGraph.dll"
             UpdateCount += 1
         End If
         If CompareVersions(WebVersion_Ribbon, CurrentVersion_Ribbon) > 0 Or PerformForceUpdate Then
-            ReDim Preserve FilesToUpdate(UpdateCount + 1 - 1)
+            ReDim Preserve FilesToUpdate(UpdateCount)
             FilesToUpdate(UpdateCount) = VersionYear & "Ribbon.dll"
             UpdateCount += 1
         End If
