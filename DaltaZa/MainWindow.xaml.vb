@@ -91,7 +91,7 @@ Class MainWindow
         Next
     End Sub
 
-    Private Sub _Downloader_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles MyFileDownload.FileDownloadSizeObtained
+    Private Sub MyFileDownload_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles MyFileDownload.FileDownloadSizeObtained
         ProgMax = Convert.ToInt32(iFileSize)
         ProgCurrent = 0
         Me.Dispatcher.BeginInvoke(New Action(AddressOf UpdateUI))
@@ -100,7 +100,7 @@ Class MainWindow
     Private Delegate Sub UpdateUIDelegate()
     Private Delegate Sub CloseUIDelegate()
 
-    Private Sub _Downloader_FileDownloadComplete() Handles MyFileDownload.FileDownloadComplete
+    Private Sub MyFileDownload_FileDownloadComplete() Handles MyFileDownload.FileDownloadComplete
         ProgCurrent = 0
         LabelMessage = "Comparing Version Information"
         ProgressMessage = ""
@@ -108,17 +108,17 @@ Class MainWindow
         Me.Dispatcher.BeginInvoke(New Action(AddressOf UpdateUI))
     End Sub
 
-    Private Sub _Downloader_FileDownloadFailed(ex As Exception) Handles MyFileDownload.FileDownloadFailed
+    Private Sub MyFileDownload_FileDownloadFailed(ex As Exception) Handles MyFileDownload.FileDownloadFailed
         If Not QuietInstall Then MsgBox("An error has occured during download: " & ex.Message)
     End Sub
 
-    Private Sub _Downloader_AmountDownloadedChanged(iNewProgress As Long) Handles MyFileDownload.AmountDownloadedChanged
+    Private Sub MyFileDownload_AmountDownloadedChanged(iNewProgress As Long) Handles MyFileDownload.AmountDownloadedChanged
         ProgressMessage = WebFileDownloader.FormatFileSize(iNewProgress) & " of " & WebFileDownloader.FormatFileSize(ProgMax) & " downloaded"
         ProgCurrent = Convert.ToInt32(iNewProgress)
         Me.Dispatcher.BeginInvoke(New Action(AddressOf UpdateUI))
     End Sub
 
-    Private Sub _Downloader_FileDownloadStopped() Handles MyFileDownload.FileDownloadStopped
+    Private Sub MyFileDownload_FileDownloadStopped() Handles MyFileDownload.FileDownloadStopped
         UpdateCancelled = True
         CancelDisable = True
         LabelMessage = "Update Cancelled"
@@ -435,7 +435,7 @@ continueBackgroundWorker:
     Private Sub BackgroundWorker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker.RunWorkerCompleted
     End Sub
 
-    Private Sub CancelButton_Click_1(sender As Object, e As Windows.RoutedEventArgs) Handles CancelButton.Click
+    Private Sub CancelButton_Click(sender As Object, e As Windows.RoutedEventArgs) Handles CancelButton.Click
         If MyFileDownload IsNot Nothing Then MyFileDownload.StopDownload()
     End Sub
 
