@@ -102,7 +102,7 @@ Partial Public Class ElementTagger
                     If AllLinesList(LineIndex).Trim = "" Then Continue For
                     ' Fields are split on tab and read purely by position, so the index order here
                     ' must match the order WriteTextFileFromPresets writes them in.
-                    Dim WordArray() As String = AllLinesList(LineIndex).Split(Chr(&H9))
+                    Dim WordArray() As String = AllLinesList(LineIndex).Split(ControlChars.Tab)
                     ' Only lines whose first field is exactly "TagPreset" become entries; every
                     ' other line is ignored without a message.
                     If WordArray(0) = "TagPreset" Then
@@ -229,44 +229,44 @@ Partial Public Class ElementTagger
             ' Field order mirrors the indices read in ReadElementTaggerPresetsFromTextFile.
             ' Booleans are written with CStr as "True"/"False" so CBool reads them back. The five
             ' trailing tabs add empty fields 38 to 42, which the reader never looks at.
-            Entry = "TagPreset" & Chr(&H9) & ExistingTagProperty.PresetName &
-                    Chr(&H9) & ExistingTagProperty.TagPresetDescription &
-                    Chr(&H9) & ExistingTagProperty.Category &
-                    Chr(&H9) & ExistingTagProperty.FamilyType &
-                    Chr(&H9) & ExistingTagProperty.Orientation &
-                    Chr(&H9) & CStr(ExistingTagProperty.HasLeader) &
-                    Chr(&H9) & ExistingTagProperty.LeaderType &
-                    Chr(&H9) & ExistingTagProperty.OffsetFrom &
-                    Chr(&H9) & ExistingTagProperty.OffsetUnits &
-                    Chr(&H9) & ExistingTagProperty.OffsetX &
-                    Chr(&H9) & ExistingTagProperty.OffsetXOperand &
-                    Chr(&H9) & ExistingTagProperty.OffsetXParameter &
-                    Chr(&H9) & ExistingTagProperty.XFactor &
-                    Chr(&H9) & ExistingTagProperty.OffsetY &
-                    Chr(&H9) & ExistingTagProperty.OffsetYOperand &
-                    Chr(&H9) & ExistingTagProperty.OffsetYParameter &
-                    Chr(&H9) & ExistingTagProperty.Yfactor &
-                    Chr(&H9) & CStr(ExistingTagProperty.RelativeToRotation) &
-                    Chr(&H9) & CStr(ExistingTagProperty.OnlyTagIf) &
-                    Chr(&H9) & ExistingTagProperty.Param1 &
-                    Chr(&H9) & ExistingTagProperty.Param1Operator &
-                    Chr(&H9) & ExistingTagProperty.CompareValue1 &
-                    Chr(&H9) & ExistingTagProperty.Param2 &
-                    Chr(&H9) & ExistingTagProperty.Param2Operator &
-                    Chr(&H9) & ExistingTagProperty.CompareValue2 &
-                    Chr(&H9) & CStr(ExistingTagProperty.Rotation180DegreeLimit) &
-                    Chr(&H9) & CStr(ExistingTagProperty.ParametersAreDistanceType) &
-                    Chr(&H9) & CStr(ExistingTagProperty.UseScaleFactor) &
-                    Chr(&H9) & ExistingTagProperty.BaseScaleFactor &
-                    Chr(&H9) & CStr(ExistingTagProperty.RotationSameSideLimit) &
-                    Chr(&H9) & CStr(ExistingTagProperty.UseORforParams) &
-                    Chr(&H9) & ExistingTagProperty.Param3 &
-                    Chr(&H9) & ExistingTagProperty.Param3Operator &
-                    Chr(&H9) & ExistingTagProperty.CompareValue3 &
-                    Chr(&H9) & ExistingTagProperty.Param4 &
-                    Chr(&H9) & ExistingTagProperty.Param4Operator &
-                    Chr(&H9) & ExistingTagProperty.CompareValue4 &
-                    Chr(&H9) & Chr(&H9) & Chr(&H9) & Chr(&H9) & Chr(&H9)
+            Entry = "TagPreset" & ControlChars.Tab & ExistingTagProperty.PresetName &
+                    ControlChars.Tab & ExistingTagProperty.TagPresetDescription &
+                    ControlChars.Tab & ExistingTagProperty.Category &
+                    ControlChars.Tab & ExistingTagProperty.FamilyType &
+                    ControlChars.Tab & ExistingTagProperty.Orientation &
+                    ControlChars.Tab & CStr(ExistingTagProperty.HasLeader) &
+                    ControlChars.Tab & ExistingTagProperty.LeaderType &
+                    ControlChars.Tab & ExistingTagProperty.OffsetFrom &
+                    ControlChars.Tab & ExistingTagProperty.OffsetUnits &
+                    ControlChars.Tab & ExistingTagProperty.OffsetX &
+                    ControlChars.Tab & ExistingTagProperty.OffsetXOperand &
+                    ControlChars.Tab & ExistingTagProperty.OffsetXParameter &
+                    ControlChars.Tab & ExistingTagProperty.XFactor &
+                    ControlChars.Tab & ExistingTagProperty.OffsetY &
+                    ControlChars.Tab & ExistingTagProperty.OffsetYOperand &
+                    ControlChars.Tab & ExistingTagProperty.OffsetYParameter &
+                    ControlChars.Tab & ExistingTagProperty.Yfactor &
+                    ControlChars.Tab & CStr(ExistingTagProperty.RelativeToRotation) &
+                    ControlChars.Tab & CStr(ExistingTagProperty.OnlyTagIf) &
+                    ControlChars.Tab & ExistingTagProperty.Param1 &
+                    ControlChars.Tab & ExistingTagProperty.Param1Operator &
+                    ControlChars.Tab & ExistingTagProperty.CompareValue1 &
+                    ControlChars.Tab & ExistingTagProperty.Param2 &
+                    ControlChars.Tab & ExistingTagProperty.Param2Operator &
+                    ControlChars.Tab & ExistingTagProperty.CompareValue2 &
+                    ControlChars.Tab & CStr(ExistingTagProperty.Rotation180DegreeLimit) &
+                    ControlChars.Tab & CStr(ExistingTagProperty.ParametersAreDistanceType) &
+                    ControlChars.Tab & CStr(ExistingTagProperty.UseScaleFactor) &
+                    ControlChars.Tab & ExistingTagProperty.BaseScaleFactor &
+                    ControlChars.Tab & CStr(ExistingTagProperty.RotationSameSideLimit) &
+                    ControlChars.Tab & CStr(ExistingTagProperty.UseORforParams) &
+                    ControlChars.Tab & ExistingTagProperty.Param3 &
+                    ControlChars.Tab & ExistingTagProperty.Param3Operator &
+                    ControlChars.Tab & ExistingTagProperty.CompareValue3 &
+                    ControlChars.Tab & ExistingTagProperty.Param4 &
+                    ControlChars.Tab & ExistingTagProperty.Param4Operator &
+                    ControlChars.Tab & ExistingTagProperty.CompareValue4 &
+                    ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab
             TextOutList.Add(Entry)
         Next
 

@@ -29,7 +29,7 @@ Public Class OpenProjectFolder
         sProjectFolder = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(uidoc)
 
         ' Open the project folder in Explorer with a shell command:  
-        Shell("C:\WINDOWS\explorer.exe " & Chr(34) & sProjectFolder & Chr(34), vbNormalFocus)
+        Shell("C:\WINDOWS\explorer.exe " & ControlChars.Quote & sProjectFolder & ControlChars.Quote, vbNormalFocus)
 
         ' Succeeded is returned as soon as Explorer has been started, without checking that the
         ' folder opened.
