@@ -93,8 +93,7 @@ Public Class EditKeynotes
                 Dim strings As New List(Of String)
 
 
-                ' The lines are copied into a list so one entry can be replaced in place before
-                ' the array is rebuilt.
+                ' The lines are copied into a list so one entry can be replaced in place.
                 Dim ini As Array = File.ReadAllLines(sIniFile)
                 strings.AddRange(ini)
                 Array.Clear(ini, 0, ini.Length)
@@ -108,13 +107,8 @@ Public Class EditKeynotes
                     End If
                 Next
 
-                ini = strings.ToArray
-                ' A String array implements IEnumerable(Of String), so this cast yields the same
-                ' lines.
-                Dim newIni As IEnumerable(Of String) = TryCast(ini, IEnumerable(Of String))
-
                 ' The ini is rewritten in UTF-16 whatever encoding it had before.
-                File.WriteAllLines(sIniFile, newIni, Encoding.Unicode)
+                File.WriteAllLines(sIniFile, strings, Encoding.Unicode)
 
             Else
                 MsgBox("Keynote Manager is running for the first time on this computer.  When the Keynote manager is done installing, close it and re-run from Revit." & vbCrLf & vbCrLf & "Leave the box that says 'I'm and Elvilix employee' unchecked and agree to the terms to finish the install.  Contact Chris Sample if this message appears more than one time.")

@@ -189,7 +189,7 @@ Partial Public Class ExportForm
         Dim collector As FilteredElementCollector = _
             New FilteredElementCollector(MyDoc).OfCategory(BuiltInCategory.OST_Views).OfClass(GetType(View3D))
         For Each threeDView As View3D In collector
-            ViewNamesCheckedListBox.Items.Add(CType(threeDView, Autodesk.Revit.DB.View).ViewName)
+            ViewNamesCheckedListBox.Items.Add(threeDView.ViewName)
         Next
 
         ' Set last, so the control changes made during setup (such as SaveLocationComboBox.Text)
@@ -554,7 +554,7 @@ Partial Public Class ExportForm
                                 For Each selectedViewName As String In ViewNamesCheckedListBox.CheckedItems
                                     Dim ViewID As ElementId = Nothing
                                     For Each threeDView As View3D In collector
-                                        If selectedViewName = CType(threeDView, Autodesk.Revit.DB.View).ViewName Then
+                                        If selectedViewName = threeDView.ViewName Then
                                             ViewID = threeDView.Id
                                             naviwsworksExpOptions.ViewId = ViewID
                                             Exit For
@@ -788,7 +788,7 @@ Partial Public Class ExportForm
                                     For Each selectedViewName As String In ViewNamesCheckedListBox.CheckedItems
                                         Dim ViewID As ElementId = Nothing
                                         For Each threeDView As View3D In collector
-                                            If selectedViewName = CType(threeDView, Autodesk.Revit.DB.View).ViewName Then
+                                            If selectedViewName = threeDView.ViewName Then
                                                 ViewID = threeDView.Id
                                                 naviwsworksExpOptions.ViewId = ViewID
                                                 Exit For
