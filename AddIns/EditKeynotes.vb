@@ -25,17 +25,17 @@ Public Class EditKeynotes
 
         Try
             Dim uiapp As UIApplication = revit.Application
-            Dim uidoc As Document = uiapp.ActiveUIDocument.Document
+            Dim doc As Document = uiapp.ActiveUIDocument.Document
 
             Dim sCentralModelFullfilepath As String = Nothing
 
-            If uidoc.IsWorkshared = True Then
-                If uidoc.GetWorksharingCentralModelPath IsNot Nothing Then
-                    sCentralModelFullfilepath = ModelPathUtils.ConvertModelPathToUserVisiblePath(uidoc.GetWorksharingCentralModelPath)
+            If doc.IsWorkshared = True Then
+                If doc.GetWorksharingCentralModelPath IsNot Nothing Then
+                    sCentralModelFullfilepath = ModelPathUtils.ConvertModelPathToUserVisiblePath(doc.GetWorksharingCentralModelPath)
                 End If
             End If
 
-            Dim sPathname As String = uidoc.PathName
+            Dim sPathname As String = doc.PathName
             Dim sWhichPath As String
             If sCentralModelFullfilepath <> Nothing Then
                 sWhichPath = sCentralModelFullfilepath
@@ -61,7 +61,7 @@ Public Class EditKeynotes
             End If
 
             Dim oGeneraltools As New GeneralTools
-            Dim strCentralSharedFilesFolderPath As String = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(uidoc)
+            Dim strCentralSharedFilesFolderPath As String = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(doc)
             Dim sKeynotesFile As String = strCentralSharedFilesFolderPath & "Revit_Keynotes_" & sFileName & ".txt"
 
             'if the keynotes file does not exist, copy the defaults in, if they are there, create it from the resx if not

@@ -259,10 +259,10 @@ Partial Public Class ElementTagger
                     ' resolve to an element are skipped, and selected elements are always treated
                     ' as host elements with no link instance.
                     For Each id As ElementId In MyUIDoc.Selection.GetElementIds()
-                        Dim eltOnlyAssembly As Element = MyDoc.GetElement(id)
-                        If eltOnlyAssembly IsNot Nothing Then
+                        Dim SelectedElem As Element = MyDoc.GetElement(id)
+                        If SelectedElem IsNot Nothing Then
                             Dim xElementViewPair As New ElementViewPair
-                            xElementViewPair.Elem = eltOnlyAssembly
+                            xElementViewPair.Elem = SelectedElem
                             xElementViewPair.View = AllView
                             xElementViewPair.MyDocTransform = TransformMyDoc
                             ElemViewPairs.Add(xElementViewPair)
@@ -278,10 +278,10 @@ Partial Public Class ElementTagger
             ' the active view.
             Dim CurrentView As View = MyUIDoc.Document.ActiveView
             For Each id As ElementId In MyUIDoc.Selection.GetElementIds()
-                Dim eltOnlyAssembly As Element = MyDoc.GetElement(id)
-                If eltOnlyAssembly IsNot Nothing Then
+                Dim SelectedElem As Element = MyDoc.GetElement(id)
+                If SelectedElem IsNot Nothing Then
                     Dim xElementViewPair As New ElementViewPair
-                    xElementViewPair.Elem = eltOnlyAssembly
+                    xElementViewPair.Elem = SelectedElem
                     xElementViewPair.View = CurrentView
                     xElementViewPair.MyDocTransform = TransformMyDoc
                     ElemViewPairs.Add(xElementViewPair)

@@ -60,8 +60,8 @@ Partial Public Class ElementTagger
             ComboBoxCategory.Text = ComboBoxCategory.Items(0)
         End If
 
-        Dim LinkMaterialFilter As New Autodesk.Revit.DB.FilteredElementCollector(MyDoc)
-        ListOfLinkedModelElements = LinkMaterialFilter.OfCategory(Autodesk.Revit.DB.BuiltInCategory.OST_RvtLinks).ToElements
+        Dim LinkCollector As New Autodesk.Revit.DB.FilteredElementCollector(MyDoc)
+        ListOfLinkedModelElements = LinkCollector.OfCategory(Autodesk.Revit.DB.BuiltInCategory.OST_RvtLinks).ToElements
 
         ' Presets must be read before SetListBoxesFromPresets, which builds the list box from
         ' ListOfPresetNames. Selecting "<None>" first means RefreshTagListFromSelectedPreset shows

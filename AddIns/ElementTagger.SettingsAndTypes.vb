@@ -131,12 +131,12 @@ Partial Public Class ElementTagger
     Private Sub WatchVideoButton_Click(sender As Object, e As EventArgs) Handles WatchVideoButton.Click
 
         Try
-            ' Despite the variable name, this is the Windows domain name, not the user name. It is
-            ' upper-cased so the comparisons below do not depend on the case of the domain name.
-            Dim CurrentUsername As String = Environment.UserDomainName.ToUpper
+            ' The Windows domain name, upper-cased so the comparisons below do not depend on its
+            ' case.
+            Dim CurrentDomainName As String = Environment.UserDomainName.ToUpper
             ' If the domain contains the first literal or equals the second exactly, the first
             ' video address opens. Any other domain opens the second address.
-            If CurrentUsername.Contains("GARNETRA") Or CurrentUsername = "TT" Then
+            If CurrentDomainName.Contains("GARNETRA") Or CurrentDomainName = "TT" Then
                 System.Diagnostics.Process.Start("https://videos.example/element-tagger-internal")
 
             Else

@@ -309,21 +309,21 @@ Partial Public Class ExportForm
 
         ' A single options object is shared by every model in the run. ExportScope and ViewId are
         ' overwritten before each NWC export, so each call sees only what was set just before it.
-        Dim naviwsworksExpOptions As NavisworksExportOptions = New NavisworksExportOptions()
+        Dim navisworksExpOptions As NavisworksExportOptions = New NavisworksExportOptions()
         ' The other NWC settings here (element properties on, missing materials not searched) are
         ' fixed for every model. Level splitting and the inclusion of linked files come from the
         ' user's choices.
-        naviwsworksExpOptions.ConvertElementProperties = True
+        navisworksExpOptions.ConvertElementProperties = True
         ' The coordinate system follows the Internal radio button; any other state, including the
         ' designer default, gives Shared.
         If RadioButtonInternalCoordinates.Checked Then
-            naviwsworksExpOptions.Coordinates = NavisworksCoordinates.Internal
+            navisworksExpOptions.Coordinates = NavisworksCoordinates.Internal
         Else
-            naviwsworksExpOptions.Coordinates = NavisworksCoordinates.Shared
+            navisworksExpOptions.Coordinates = NavisworksCoordinates.Shared
         End If
-        naviwsworksExpOptions.DivideFileIntoLevels = AutoSplitLevels
-        naviwsworksExpOptions.ExportLinks = ExportLinksInNWC
-        naviwsworksExpOptions.FindMissingMaterials = False
+        navisworksExpOptions.DivideFileIntoLevels = AutoSplitLevels
+        navisworksExpOptions.ExportLinks = ExportLinksInNWC
+        navisworksExpOptions.FindMissingMaterials = False
 
         Dim saveAsOpts As SaveAsOptions = New SaveAsOptions()
         ' Existing files at the target are overwritten. SaveAsCentral makes each detached
@@ -539,16 +539,16 @@ Partial Public Class ExportForm
                             ' Whole-model export names the file by changing the extension of the
                             ' file name: Tower.rvt becomes Tower.nwc in ExportRoot.
                             If IsEntireModel Then
-                                naviwsworksExpOptions.ExportScope = NavisworksExportScope.Model
+                                navisworksExpOptions.ExportScope = NavisworksExportScope.Model
                                 RVTDoc.Export(ExportRoot,
                                          IO.Path.ChangeExtension(RVTFileName, "nwc"),
-                                         naviwsworksExpOptions)
+                                         navisworksExpOptions)
                             Else
                                 ' One NWC is made for each checked view name that exists as a 3D
                                 ' view in this model, named after the model and the view: for
                                 ' example Tower.rvt with view "Coord" gives Tower-Coord.nwc. A
                                 ' missing view adds one message per model and view name.
-                                naviwsworksExpOptions.ExportScope = NavisworksExportScope.View
+                                navisworksExpOptions.ExportScope = NavisworksExportScope.View
                                 Dim collector As FilteredElementCollector =
                                     New FilteredElementCollector(RVTDoc).OfCategory(BuiltInCategory.OST_Views).OfClass(GetType(View3D))
                                 For Each selectedViewName As String In ViewNamesCheckedListBox.CheckedItems
@@ -556,7 +556,7 @@ Partial Public Class ExportForm
                                     For Each threeDView As View3D In collector
                                         If selectedViewName = threeDView.ViewName Then
                                             ViewID = threeDView.Id
-                                            naviwsworksExpOptions.ViewId = ViewID
+                                            navisworksExpOptions.ViewId = ViewID
                                             Exit For
                                         End If
                                     Next
@@ -564,7 +564,7 @@ Partial Public Class ExportForm
                                     If Not ViewID Is Nothing Then
                                         RVTDoc.Export(ExportRoot,
                                               RVTFileName.Replace(".rvt", "-") & selectedViewName & ".nwc",
-                                              naviwsworksExpOptions)
+                                              navisworksExpOptions)
                                     Else
                                         Dim NotFoundMessage As String = "View: " & selectedViewName & " not found in model: " & RVTFileName
 
@@ -777,12 +777,12 @@ Partial Public Class ExportForm
                                 ' model, but files go under ExportRoot plus any duplicate
                                 ' subfolder.
                                 If IsEntireModel Then
-                                    naviwsworksExpOptions.ExportScope = NavisworksExportScope.Model
+                                    navisworksExpOptions.ExportScope = NavisworksExportScope.Model
                                     rvtFile.Export(ExportRoot & LinkSubfolder,
                                              IO.Path.ChangeExtension(RVTFileName, "nwc"),
-                                             naviwsworksExpOptions)
+                                             navisworksExpOptions)
                                 Else
-                                    naviwsworksExpOptions.ExportScope = NavisworksExportScope.View
+                                    navisworksExpOptions.ExportScope = NavisworksExportScope.View
                                     Dim collector As FilteredElementCollector =
                                         New FilteredElementCollector(rvtFile).OfCategory(BuiltInCategory.OST_Views).OfClass(GetType(View3D))
                                     For Each selectedViewName As String In ViewNamesCheckedListBox.CheckedItems
@@ -790,7 +790,7 @@ Partial Public Class ExportForm
                                         For Each threeDView As View3D In collector
                                             If selectedViewName = threeDView.ViewName Then
                                                 ViewID = threeDView.Id
-                                                naviwsworksExpOptions.ViewId = ViewID
+                                                navisworksExpOptions.ViewId = ViewID
                                                 Exit For
                                             End If
                                         Next
@@ -798,7 +798,7 @@ Partial Public Class ExportForm
                                         If Not ViewID Is Nothing Then
                                             rvtFile.Export(ExportRoot & LinkSubfolder,
                                                   RVTFileName.Replace(".rvt", "-") & selectedViewName & ".nwc",
-                                                  naviwsworksExpOptions)
+                                                  navisworksExpOptions)
                                         Else
                                             Dim NotFoundMessage As String = "View: " & selectedViewName & " not found in model: " & RVTFileName
 

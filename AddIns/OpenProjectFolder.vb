@@ -19,14 +19,14 @@ Public Class OpenProjectFolder
     Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
 
         Dim uiapp As UIApplication = revit.Application
-        Dim uidoc As Document = uiapp.ActiveUIDocument.Document
+        Dim doc As Document = uiapp.ActiveUIDocument.Document
 
         Dim sProjectFolder As String
 
         'Note:  This function should have the same compatibility with BIM 360 as GetSharedFilesFolderPath
         'No need for BIM 360 specific ompatiblibility if updates to GetSharedFilesFolderPath work with BIM 360.
         Dim oGeneraltools As New GeneralTools
-        sProjectFolder = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(uidoc)
+        sProjectFolder = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(doc)
 
         ' Open the project folder in Explorer with a shell command:  
         Shell("C:\WINDOWS\explorer.exe " & ControlChars.Quote & sProjectFolder & ControlChars.Quote, vbNormalFocus)

@@ -26,7 +26,7 @@ Public Class RefreshKeynoteDB
     Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
 
         Dim uiapp As UIApplication = revit.Application
-        Dim uidoc As Document = uiapp.ActiveUIDocument.Document
+        Dim doc As Document = uiapp.ActiveUIDocument.Document
 
         ' Revit runs a posted command only after this external command returns, so that command
         ' starts after the file work below has finished.
@@ -36,13 +36,13 @@ Public Class RefreshKeynoteDB
 
         ' A workshared model takes its keynote name from the central model, so users of the same
         ' central file share one keynote file.
-        If uidoc.IsWorkshared = True Then
-            If uidoc.GetWorksharingCentralModelPath IsNot Nothing Then
-                sCentralModelFullfilepath = ModelPathUtils.ConvertModelPathToUserVisiblePath(uidoc.GetWorksharingCentralModelPath)
+        If doc.IsWorkshared = True Then
+            If doc.GetWorksharingCentralModelPath IsNot Nothing Then
+                sCentralModelFullfilepath = ModelPathUtils.ConvertModelPathToUserVisiblePath(doc.GetWorksharingCentralModelPath)
             End If
         End If
 
-        Dim sPathname As String = uidoc.PathName
+        Dim sPathname As String = doc.PathName
         Dim sWhichPath As String
         If sCentralModelFullfilepath <> Nothing Then
             sWhichPath = sCentralModelFullfilepath
@@ -70,7 +70,7 @@ Public Class RefreshKeynoteDB
         End If
 
         Dim oGeneraltools As New GeneralTools
-        Dim strCentralSharedFilesFolderPath As String = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(uidoc)
+        Dim strCentralSharedFilesFolderPath As String = oGeneraltools.GetOrSetCentralSharedFilesFolderPath(doc)
         Dim sKeynotesFile As String = strCentralSharedFilesFolderPath & "Revit_Keynotes_" & sFileName & ".txt"
 
         'if the keynotes file does not exist, copy the defaults in, if they are there, create it from the resx if not
