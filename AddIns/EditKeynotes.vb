@@ -116,9 +116,8 @@ Public Class EditKeynotes
 
             'run Keynote Manager executable
             Dim sKeynoteManagerExeFile As String = "C:\Revit\Common\Keynote Manager.exe"
-            Dim i4 As Integer
             ' Shell starts the editor and returns without waiting for it to close.
-            i4 = Shell(sKeynoteManagerExeFile, AppWinStyle.NormalFocus, False)
+            Shell(sKeynoteManagerExeFile, AppWinStyle.NormalFocus, False)
 
         Catch ex As Exception
             MsgBox("Error: " & ex.Message)

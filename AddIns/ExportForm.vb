@@ -205,7 +205,7 @@ Partial Public Class ExportForm
     ''' </summary>
     Public Function EnumWindowsProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
         Dim sb As StringBuilder = New StringBuilder(256)
-        Dim result As Integer = User32.GetWindowText(hwnd, sb, sb.Capacity)
+        User32.GetWindowText(hwnd, sb, sb.Capacity)
         Dim strTitle As String = sb.ToString()
         ' Untitled windows are skipped; returning True keeps the enumeration going.
         If strTitle.Length = 0 Then Return True
@@ -217,7 +217,7 @@ Partial Public Class ExportForm
         End If
         ' The same hwnd is handed to EnumChildWindows so EnumChildProc can look for a button among
         ' this window's children.
-        Dim result2 As Integer = User32.EnumChildWindows(hwnd, AddressOf EnumChildProc, 0)
+        User32.EnumChildWindows(hwnd, AddressOf EnumChildProc, 0)
         Return False ' false causes it to stop EnumWindows()
     End Function
     ''' <summary>
@@ -925,10 +925,6 @@ EndExport:
     ''' with result code 1, whatever dialog it is.
     ''' </summary>
     Private Sub AppDialogShowingHandler(ByVal sender As Object, ByVal args As Autodesk.Revit.UI.Events.DialogBoxShowingEventArgs)
-        Dim dbID As String = args.DialogId
-        Dim tdArgs As Autodesk.Revit.UI.Events.TaskDialogShowingEventArgs = TryCast(args, Autodesk.Revit.UI.Events.TaskDialogShowingEventArgs)
-        Dim message As String = ""
-        If tdArgs IsNot Nothing Then message = tdArgs.Message
         args.OverrideResult(1)
     End Sub
     ''' <summary>

@@ -148,10 +148,8 @@ Public Class RefreshKeynoteDB
 
         ' ********************************************************************************************
         ' Run updater executable.
-        Dim i4 As Integer
-        ' Wait is False, so Shell returns the process id at once and the command does not wait for
-        ' the updater.
-        i4 = Shell(sKeynotingExeFile, AppWinStyle.MaximizedFocus, False)
+        ' Wait is False, so Shell returns at once and the command does not wait for the updater.
+        Shell(sKeynotingExeFile, AppWinStyle.MaximizedFocus, False)
 
         Return Result.Succeeded
 
