@@ -116,7 +116,7 @@ Partial Public Class ElementTagger
                     ' element's id is compared instead.
                     Dim FoundTagElemId As ElementId = IndTag.TaggedLocalElementId
 
-                    If FoundTagElemId = New ElementId(-1) Then
+                    If FoundTagElemId = ElementId.InvalidElementId Then
                         If IndTag.TaggedElementId IsNot Nothing Then
                             FoundTagElemId = IndTag.TaggedElementId.LinkedElementId
                         End If
