@@ -69,7 +69,7 @@ public class InstallManagerTests
         // Revit starts the install manager from its own manifest in the per-computer plug-in folder.
         string manager = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Autodesk/ApplicationPlugins/ZenvaRexToolsInstallManager2019.bundle/";
         Directory.CreateDirectory(manager);
-        File.Copy(Run.Bin + "../004_Revit/src/ZenvaRexToolsInstallManager2019.addin", manager + "ZenvaRexToolsInstallManager2019.addin", true);
+        File.Copy(Run.Bin + "../RFInstallManager/ZenvaRexToolsInstallManager2019.addin", manager + "ZenvaRexToolsInstallManager2019.addin", true);
         try
         {
             var h = Run.Host();
