@@ -107,7 +107,7 @@ namespace Revit.GARRILOR
                                 // A locked or read-only library fails here and is ignored without
                                 // a message. The version is then not recorded, so the update is
                                 // retried on the next start.
-                                File.WriteAllBytes(dllPath, global::RFInstallManager.Properties.Resources._2019Ribbon);
+                                File.WriteAllBytes(dllPath, Resources._2019Ribbon);
 
                                 // Recorded only after the write succeeds, so the settings file
                                 // lists only versions actually put in place.
@@ -126,7 +126,7 @@ namespace Revit.GARRILOR
                         {
                             try
                             {
-                                File.WriteAllBytes(dllPath, global::RFInstallManager.Properties.Resources._2019Bridge);
+                                File.WriteAllBytes(dllPath, Resources._2019Bridge);
 
                                 FileRoutines.WriteorCreateValueAndIni(IniFilePath, "2019Bridge", Bridge_version);
                             }
@@ -143,7 +143,7 @@ namespace Revit.GARRILOR
                         {
                             try
                             {
-                                File.WriteAllBytes(dllPath, global::RFInstallManager.Properties.Resources._2019AddIns);
+                                File.WriteAllBytes(dllPath, Resources._2019AddIns);
 
                                 FileRoutines.WriteorCreateValueAndIni(IniFilePath, "2019AddIns", AddIns_version);
                             }
@@ -162,7 +162,7 @@ namespace Revit.GARRILOR
                         {
                             try
                             {
-                                File.WriteAllBytes(dllPath, global::RFInstallManager.Properties.Resources._2019ParameterXfmr);
+                                File.WriteAllBytes(dllPath, Resources._2019ParameterXfmr);
 
                                 FileRoutines.WriteorCreateValueAndIni(IniFilePath, "2019ParameterXfmr", ParameterXfmr_version);
                             }
@@ -179,7 +179,7 @@ namespace Revit.GARRILOR
                         {
                             try
                             {
-                                File.WriteAllBytes(dllPath, global::RFInstallManager.Properties.Resources._2019FormGraph);
+                                File.WriteAllBytes(dllPath, Resources._2019FormGraph);
 
                                 FileRoutines.WriteorCreateValueAndIni(IniFilePath, "2019FormGraph", FormGraph_version);
                             }
@@ -198,28 +198,28 @@ namespace Revit.GARRILOR
                     // Resources.
                     Directory.CreateDirectory(RFToolsInstallFolder);
                     Directory.CreateDirectory(RFToolsInstallFolder + @"Contents\Help\Resources");
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019AddIns.dll", global::RFInstallManager.Properties.Resources._2019AddIns);
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019Bridge.dll", global::RFInstallManager.Properties.Resources._2019Bridge);
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019FormGraph.dll", global::RFInstallManager.Properties.Resources._2019FormGraph);
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019ParameterXfmr.dll", global::RFInstallManager.Properties.Resources._2019ParameterXfmr);
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019Ribbon.dll", global::RFInstallManager.Properties.Resources._2019Ribbon);
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019AddIns.dll", Resources._2019AddIns);
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019Bridge.dll", Resources._2019Bridge);
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019FormGraph.dll", Resources._2019FormGraph);
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019ParameterXfmr.dll", Resources._2019ParameterXfmr);
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\2019Ribbon.dll", Resources._2019Ribbon);
                     // The manifest is written after the libraries it points to. A failure earlier
                     // in this block leaves no manifest, so the next start retries the full
                     // install.
-                    File.WriteAllBytes(PerUserAddinFolder + "ZenvarexToolsForRevit" + VersionYear + ".addin", global::RFInstallManager.Properties.Resources.ZenvarexToolsForRevit2019);
+                    File.WriteAllBytes(PerUserAddinFolder + "ZenvarexToolsForRevit" + VersionYear + ".addin", Resources.ZenvarexToolsForRevit2019);
 
-                    File.WriteAllText(RFToolsInstallFolder + @"Contents\Help\ZenvarexToolsForRevit2019Help.htm", global::RFInstallManager.Properties.Resources.ZenvarexToolsForRevit2019Help);
-                    File.WriteAllText(RFToolsInstallFolder + @"Contents\Help\Resources\appstore-combined.min.css", global::RFInstallManager.Properties.Resources.appstore_combined_min);
+                    File.WriteAllText(RFToolsInstallFolder + @"Contents\Help\ZenvarexToolsForRevit2019Help.htm", Resources.ZenvarexToolsForRevit2019Help);
+                    File.WriteAllText(RFToolsInstallFolder + @"Contents\Help\Resources\appstore-combined.min.css", Resources.appstore_combined_min);
                     // Bitmap.Save with only a path writes PNG data, whatever the .jpg extension
                     // says.
-                    global::RFInstallManager.Properties.Resources.mqdefault_1_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault(1).jpg");
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\Help\Resources\ZenvarexToolsForRevitUserGuide.pdf", global::RFInstallManager.Properties.Resources.ZenvarexToolsForRevitUserGuide);
-                    global::RFInstallManager.Properties.Resources.mqdefault_2_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault(2).jpg");
-                    global::RFInstallManager.Properties.Resources.mqdefault.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault.jpg");
-                    global::RFInstallManager.Properties.Resources.resized_5a683c65_cade_40b7_b128_a94a48d22d7d_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\resized_5a683c65-cade-40b7-b128-a94a48d22d7d_.png");
-                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\Help\Resources\RFT.ico", global::RFInstallManager.Properties.Resources.RFTico);
+                    Resources.mqdefault_1_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault(1).jpg");
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\Help\Resources\ZenvarexToolsForRevitUserGuide.pdf", Resources.ZenvarexToolsForRevitUserGuide);
+                    Resources.mqdefault_2_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault(2).jpg");
+                    Resources.mqdefault.Save(RFToolsInstallFolder + @"Contents\Help\Resources\mqdefault.jpg");
+                    Resources.resized_5a683c65_cade_40b7_b128_a94a48d22d7d_.Save(RFToolsInstallFolder + @"Contents\Help\Resources\resized_5a683c65-cade-40b7-b128-a94a48d22d7d_.png");
+                    File.WriteAllBytes(RFToolsInstallFolder + @"Contents\Help\Resources\RFT.ico", Resources.RFTico);
 
-                    global::RFInstallManager.Properties.Resources.ZenvaRexLogo_256.Save(RFToolsInstallFolder + @"Contents\Help\Resources\ZenvaRexLogo 256.png");
+                    Resources.ZenvaRexLogo_256.Save(RFToolsInstallFolder + @"Contents\Help\Resources\ZenvaRexLogo 256.png");
 
                     //Create RF INI doc to operate control values through RF Installer
                     string StrMyDocsLoc = null;
