@@ -222,12 +222,8 @@ namespace Revit.GARRILOR
                     Resources.ZenvaRexLogo_256.Save(RFToolsInstallFolder + @"Contents\Help\Resources\ZenvaRexLogo 256.png");
 
                     //Create RF INI doc to operate control values through RF Installer
-                    string StrMyDocsLoc = null;
-                    // Returns the same folder as MyDocsPath.
-                    StrMyDocsLoc = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-
                     string strINILoc = null;
-                    strINILoc = StrMyDocsLoc + @"\RFTools Files\";
+                    strINILoc = MyDocsPath + @"\RFTools Files\";
 
                     System.IO.Directory.CreateDirectory(strINILoc);
 
