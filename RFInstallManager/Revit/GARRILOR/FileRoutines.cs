@@ -44,23 +44,23 @@ namespace Revit.GARRILOR
         /// </summary>
         public static void WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
-            Array Lines;
-            List<string> test = new List<string>();
+            string[] Lines;
+            List<string> LineList = new List<string>();
 
             if (File.Exists(IniFilePath))
             {
                 Lines = File.ReadAllLines(IniFilePath);
 
-                test.AddRange(Lines as ICollection<string>);
+                LineList.AddRange(Lines);
                 Array.Clear(Lines, 0, Lines.Length);
 
                 int i;
                 int Found = -1;
-                for (i = 0; i <= test.Count - 1; i++)
+                for (i = 0; i <= LineList.Count - 1; i++)
                 {
                     // This is a substring match, so a line holding the key anywhere in it counts
                     // as a hit.
-                    if (test[i].Contains("[" + ParameterName + "]="))
+                    if (LineList[i].Contains("[" + ParameterName + "]="))
                     {
                         Found = i;
                         break;
@@ -69,29 +69,27 @@ namespace Revit.GARRILOR
 
                 if (Found == -1)
                 {
-                    test.Insert(test.Count, ("[" + ParameterName + "]=" + ValueToWrite));
+                    LineList.Insert(LineList.Count, ("[" + ParameterName + "]=" + ValueToWrite));
                 }
                 else
                 {
-                    test[Found] = ("[" + ParameterName + "]=" + ValueToWrite);
+                    LineList[Found] = ("[" + ParameterName + "]=" + ValueToWrite);
                 }
 
-                Lines = test.ToArray();
+                Lines = LineList.ToArray();
 
-                IEnumerable<string> collection = Lines as IEnumerable<string>;
-                System.IO.File.WriteAllLines(IniFilePath, collection, Encoding.Unicode);
+                System.IO.File.WriteAllLines(IniFilePath, Lines, Encoding.Unicode);
 
             }
 
             else
             {
 
-                test.Add("[" + ParameterName + "]=" + ValueToWrite);
+                LineList.Add("[" + ParameterName + "]=" + ValueToWrite);
 
-                Lines = test.ToArray();
+                Lines = LineList.ToArray();
 
-                IEnumerable<string> collection = Lines as IEnumerable<string>;
-                System.IO.File.WriteAllLines(IniFilePath, collection, Encoding.Unicode);
+                System.IO.File.WriteAllLines(IniFilePath, Lines, Encoding.Unicode);
             }
         }
     }
