@@ -960,60 +960,60 @@ namespace Revit.GARRILOR
                     {
                         data3Dviews.SetContextualHelp(helpForAddin);
                     }
-                    PulldownButton pddl11Dviews = RFTSharedPanel.AddItem(data3Dviews) as PulldownButton;
+                    PulldownButton sectionsPulldown = RFTSharedPanel.AddItem(data3Dviews) as PulldownButton;
 
-                    PushButton presetJwmads = pddl11Dviews.AddPushButton(new PushButtonData("3DBox", "Draw Box", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
-                    presetJwmads.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
-                    presetJwmads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    presetJwmads.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton drawBoxButton = sectionsPulldown.AddPushButton(new PushButtonData("3DBox", "Draw Box", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
+                    drawBoxButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
+                    drawBoxButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    drawBoxButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (!RemoveDocumentation)
                     {
-                        presetJwmads.SetContextualHelp(helpForAddin);
+                        drawBoxButton.SetContextualHelp(helpForAddin);
                     }
 
-                    PushButton draw1View = pddl11Dviews.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
-                    draw1View.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
-                    draw1View.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    draw1View.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton drawBoxShowCutPlaneButton = sectionsPulldown.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
+                    drawBoxShowCutPlaneButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
+                    drawBoxShowCutPlaneButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    drawBoxShowCutPlaneButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (!RemoveDocumentation)
                     {
-                        draw1View.SetContextualHelp(helpForAddin);
+                        drawBoxShowCutPlaneButton.SetContextualHelp(helpForAddin);
                     }
 
-                    PushButton presetXwmads = pddl11Dviews.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
-                    presetXwmads.ToolTip = "Create a 3D Section Box around your selected items";
-                    presetXwmads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    presetXwmads.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton selectedItemsButton = sectionsPulldown.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
+                    selectedItemsButton.ToolTip = "Create a 3D Section Box around your selected items";
+                    selectedItemsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    selectedItemsButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (!RemoveDocumentation)
                     {
-                        presetXwmads.SetContextualHelp(helpForAddin);
+                        selectedItemsButton.SetContextualHelp(helpForAddin);
                     }
 
-                    PushButton presetAMads = pddl11Dviews.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
-                    presetAMads.ToolTip = "Create a new 3D View for the current level";
-                    presetAMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D32);
-                    presetAMads.Image = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D16);
+                    PushButton levelOnlyButton = sectionsPulldown.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
+                    levelOnlyButton.ToolTip = "Create a new 3D View for the current level";
+                    levelOnlyButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D32);
+                    levelOnlyButton.Image = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D16);
                     if (!RemoveDocumentation)
                     {
-                        presetAMads.SetContextualHelp(helpForAddin);
+                        levelOnlyButton.SetContextualHelp(helpForAddin);
                     }
 
-                    PushButton presetAMvMads = pddl11Dviews.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
-                    presetAMvMads.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
-                    presetAMvMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice32);
-                    presetAMvMads.Image = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice16);
+                    PushButton ceilingButton = sectionsPulldown.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
+                    ceilingButton.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
+                    ceilingButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice32);
+                    ceilingButton.Image = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice16);
                     if (!RemoveDocumentation)
                     {
-                        presetAMvMads.SetContextualHelp(helpForAddin);
+                        ceilingButton.SetContextualHelp(helpForAddin);
                     }
 
-                    PushButton presetAMvvMads = pddl11Dviews.AddPushButton(new PushButtonData("3DLevels", "All Levels", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViews"));
-                    presetAMvvMads.ToolTip = "Create a new 3D View for each level in the project";
-                    presetAMvvMads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LevelSlice32);
-                    presetAMvvMads.Image = LoadBitmap(Ribbon.Properties.Resources.LevelSlice16);
+                    PushButton allLevelsButton = sectionsPulldown.AddPushButton(new PushButtonData("3DLevels", "All Levels", RibbonFilePath, "Revit.GARRILOR.UpdateCreate3DViews"));
+                    allLevelsButton.ToolTip = "Create a new 3D View for each level in the project";
+                    allLevelsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LevelSlice32);
+                    allLevelsButton.Image = LoadBitmap(Ribbon.Properties.Resources.LevelSlice16);
                     if (!RemoveDocumentation)
                     {
-                        presetAMvvMads.SetContextualHelp(helpForAddin);
+                        allLevelsButton.SetContextualHelp(helpForAddin);
                     }
 
                 }
@@ -1159,68 +1159,68 @@ namespace Revit.GARRILOR
                         data1m.SetContextualHelp(helpForAddin);
                     }
 
-                    PulldownButton pb11k = null;
-                    PulldownButton pb11I = null;
+                    PulldownButton rayCastPulldown = null;
+                    PulldownButton cadLinkPulldown = null;
 
                     if (ShowButton_RayCastTools && ShowButton_ZoomSelection && ShowButton_OpenCADLink)
                     {
-                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1l, data1m);
-                        pb11k = STIpc111[0] as PulldownButton;
-                        PushButton pb11l = STIpc111[1] as PushButton;
-                        pb11I = STIpc111[2] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTSharedPanel.AddStackedItems(data1k, data1l, data1m);
+                        rayCastPulldown = stackedItems[0] as PulldownButton;
+                        PushButton zoomSelectionButton = stackedItems[1] as PushButton;
+                        cadLinkPulldown = stackedItems[2] as PulldownButton;
 
                     }
                     else if (ShowButton_RayCastTools && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == false)
                     {
-                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1l);
-                        pb11k = STIpc111[0] as PulldownButton;
-                        PushButton pb11l = STIpc111[1] as PushButton;
+                        IList<RibbonItem> stackedItems = RFTSharedPanel.AddStackedItems(data1k, data1l);
+                        rayCastPulldown = stackedItems[0] as PulldownButton;
+                        PushButton zoomSelectionButton = stackedItems[1] as PushButton;
                     }
                     else if (ShowButton_RayCastTools && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == false)
                     {
-                        pb11k = RFTSharedPanel.AddItem(data1k) as PulldownButton;
+                        rayCastPulldown = RFTSharedPanel.AddItem(data1k) as PulldownButton;
                     }
                     else if (ShowButton_RayCastTools == true && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == true)
                     {
-                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1k, data1m);
-                        pb11k = STIpc111[0] as PulldownButton;
-                        pb11I = STIpc111[1] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTSharedPanel.AddStackedItems(data1k, data1m);
+                        rayCastPulldown = stackedItems[0] as PulldownButton;
+                        cadLinkPulldown = stackedItems[1] as PulldownButton;
                     }
                     else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == true)
                     {
-                        IList<RibbonItem> STIpc111 = RFTSharedPanel.AddStackedItems(data1l, data1m);
-                        PushButton pb11l = STIpc111[0] as PushButton;
-                        pb11I = STIpc111[1] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTSharedPanel.AddStackedItems(data1l, data1m);
+                        PushButton zoomSelectionButton = stackedItems[0] as PushButton;
+                        cadLinkPulldown = stackedItems[1] as PulldownButton;
                     }
                     else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == true && ShowButton_OpenCADLink == false)
                     {
-                        PushButton pb11l = RFTSharedPanel.AddItem(data1l) as PushButton;
+                        PushButton zoomSelectionButton = RFTSharedPanel.AddItem(data1l) as PushButton;
                     }
                     else if (ShowButton_RayCastTools == false && ShowButton_ZoomSelection == false && ShowButton_OpenCADLink == true)
                     {
-                        pb11I = RFTSharedPanel.AddItem(data1m) as PulldownButton;
+                        cadLinkPulldown = RFTSharedPanel.AddItem(data1m) as PulldownButton;
                     }
 
 
                     //CAD Link Tool Section
                     if (ShowButton_OpenCADLink)
                     {
-                        PushButton presetHavads3 = pb11I.AddPushButton(new PushButtonData("OpenCADLink", "Open CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateOpenSelectedLink"));
-                        presetHavads3.ToolTip = "Open selected linked CAD file for editing.";
-                        presetHavads3.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
-                        presetHavads3.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
+                        PushButton openCADLinkButton = cadLinkPulldown.AddPushButton(new PushButtonData("OpenCADLink", "Open CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateOpenSelectedLink"));
+                        openCADLinkButton.ToolTip = "Open selected linked CAD file for editing.";
+                        openCADLinkButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
+                        openCADLinkButton.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
                         if (!RemoveDocumentation)
                         {
-                            presetHavads3.SetContextualHelp(helpForAddin);
+                            openCADLinkButton.SetContextualHelp(helpForAddin);
                         }
 
-                        PushButton preset1Havads3 = pb11I.AddPushButton(new PushButtonData("ReloadCADLink", "Reload CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateReloadCADLink"));
-                        preset1Havads3.ToolTip = "Reload selected CAD link.";
-                        preset1Havads3.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
-                        preset1Havads3.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
+                        PushButton reloadCADLinkButton = cadLinkPulldown.AddPushButton(new PushButtonData("ReloadCADLink", "Reload CAD Link", RibbonFilePath, "Revit.GARRILOR.UpdateReloadCADLink"));
+                        reloadCADLinkButton.ToolTip = "Reload selected CAD link.";
+                        reloadCADLinkButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LinkCAD32);
+                        reloadCADLinkButton.Image = LoadBitmap(Ribbon.Properties.Resources.LinkCAD16);
                         if (!RemoveDocumentation)
                         {
-                            preset1Havads3.SetContextualHelp(helpForAddin);
+                            reloadCADLinkButton.SetContextualHelp(helpForAddin);
                         }
                     }
 
@@ -1228,40 +1228,40 @@ namespace Revit.GARRILOR
                     if (ShowButton_RayCastTools)
                     {
                         // 1st Pushbutton  
-                        PushButton preset1Havads = pb11k.AddPushButton(new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveDown"));
-                        preset1Havads.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                        preset1Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown32red);
-                        preset1Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown16red);
+                        PushButton moveDownButton = rayCastPulldown.AddPushButton(new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveDown"));
+                        moveDownButton.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        moveDownButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown32red);
+                        moveDownButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown16red);
                         if (!RemoveDocumentation)
                         {
-                            preset1Havads.SetContextualHelp(helpForAddin);
+                            moveDownButton.SetContextualHelp(helpForAddin);
                         }
 
-                        PushButton preset4Havads = pb11k.AddPushButton(new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveUp"));
-                        preset4Havads.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                        preset4Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp32red);
-                        preset4Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp16red);
+                        PushButton moveUpButton = rayCastPulldown.AddPushButton(new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveUp"));
+                        moveUpButton.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        moveUpButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp32red);
+                        moveUpButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp16red);
                         if (!RemoveDocumentation)
                         {
-                            preset4Havads.SetContextualHelp(helpForAddin);
+                            moveUpButton.SetContextualHelp(helpForAddin);
                         }
 
-                        PushButton preset7Havads = pb11k.AddPushButton(new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall"));
-                        preset7Havads.ToolTip = "Move element to nearest wall.";
-                        preset7Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight32);
-                        preset7Havads.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight16);
+                        PushButton moveToClosestWallButton = rayCastPulldown.AddPushButton(new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall"));
+                        moveToClosestWallButton.ToolTip = "Move element to nearest wall.";
+                        moveToClosestWallButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight32);
+                        moveToClosestWallButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight16);
                         if (!RemoveDocumentation)
                         {
-                            preset7Havads.SetContextualHelp(helpForAddin);
+                            moveToClosestWallButton.SetContextualHelp(helpForAddin);
                         }
 
-                        PushButton presex1Havads = pb11k.AddPushButton(new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceCopyWindows"));
-                        presex1Havads.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
-                        presex1Havads.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CopyWindows32);
-                        presex1Havads.Image = LoadBitmap(Ribbon.Properties.Resources.CopyWindows16);
+                        PushButton copyWindowsButton = rayCastPulldown.AddPushButton(new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", RibbonFilePath, "Revit.GARRILOR.UpdateRaytraceCopyWindows"));
+                        copyWindowsButton.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
+                        copyWindowsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CopyWindows32);
+                        copyWindowsButton.Image = LoadBitmap(Ribbon.Properties.Resources.CopyWindows16);
                         if (!RemoveDocumentation)
                         {
-                            presex1Havads.SetContextualHelp(helpForAddin);
+                            copyWindowsButton.SetContextualHelp(helpForAddin);
                         }
                     }
 
@@ -1311,30 +1311,30 @@ namespace Revit.GARRILOR
                         data1d2.SetContextualHelp(helpForAddin);
                     }
 
-                    PulldownButton pb112 = null;
+                    PulldownButton circuitingPulldown = null;
 
                     if (ShowButton_Circuiting && ShowButton_FreeMove && ShowButton_SpaceAndZoneTools)
                     {
-                        IList<RibbonItem> stack1 = RFTMEPPanel.AddStackedItems(data1a2, data1c2, data1d2);
-                        pb112 = stack1[0] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTMEPPanel.AddStackedItems(data1a2, data1c2, data1d2);
+                        circuitingPulldown = stackedItems[0] as PulldownButton;
                     }
                     else if (ShowButton_Circuiting && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == false)
                     {
-                        IList<RibbonItem> STIpc112 = RFTMEPPanel.AddStackedItems(data1a2, data1c2);
-                        pb112 = STIpc112[0] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTMEPPanel.AddStackedItems(data1a2, data1c2);
+                        circuitingPulldown = stackedItems[0] as PulldownButton;
                     }
                     else if (ShowButton_Circuiting && ShowButton_FreeMove == false && ShowButton_SpaceAndZoneTools == false)
                     {
-                        pb112 = RFTMEPPanel.AddItem(data1a2) as PulldownButton;
+                        circuitingPulldown = RFTMEPPanel.AddItem(data1a2) as PulldownButton;
                     }
                     else if (ShowButton_Circuiting == true && ShowButton_FreeMove == false && ShowButton_SpaceAndZoneTools == true)
                     {
-                        IList<RibbonItem> stack1p4 = RFTMEPPanel.AddStackedItems(data1a2, data1d2);
-                        pb112 = stack1p4[0] as PulldownButton;
+                        IList<RibbonItem> stackedItems = RFTMEPPanel.AddStackedItems(data1a2, data1d2);
+                        circuitingPulldown = stackedItems[0] as PulldownButton;
                     }
                     else if (ShowButton_Circuiting == false && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == true)
                     {
-                        IList<RibbonItem> stack1p5 = RFTMEPPanel.AddStackedItems(data1c2, data1d2);
+                        IList<RibbonItem> stackedItems = RFTMEPPanel.AddStackedItems(data1c2, data1d2);
                     }
                     else if (ShowButton_Circuiting == false && ShowButton_FreeMove == true && ShowButton_SpaceAndZoneTools == false)
                     {
@@ -1348,42 +1348,42 @@ namespace Revit.GARRILOR
                     if (ShowButton_Circuiting)
                     {
                         //Remove from Circuit
-                        PushButton presetHavads5 = pb112.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", RibbonFilePath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
-                        presetHavads5.ToolTip = "Remove selected elements from circuits";
-                        presetHavads5.Image = LoadBitmap(Ribbon.Properties.Resources.Disconnect16);
-                        presetHavads5.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Disconnect32);
+                        PushButton removeFromCktButton = circuitingPulldown.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", RibbonFilePath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
+                        removeFromCktButton.ToolTip = "Remove selected elements from circuits";
+                        removeFromCktButton.Image = LoadBitmap(Ribbon.Properties.Resources.Disconnect16);
+                        removeFromCktButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Disconnect32);
                         if (!RemoveDocumentation)
                         {
-                            presetHavads5.SetContextualHelp(helpForAddin);
+                            removeFromCktButton.SetContextualHelp(helpForAddin);
                         }
 
 
                         //Merge Circuits
-                        PushButton presetHavads2 = pb112.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", RibbonFilePath, "Revit.GARRILOR.UpdateMergeCkts"));
-                        presetHavads2.ToolTip = "Merge selected circuits or move all circuits to a new panel";
-                        presetHavads2.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
-                        presetHavads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
+                        PushButton mergeCktsButton = circuitingPulldown.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", RibbonFilePath, "Revit.GARRILOR.UpdateMergeCkts"));
+                        mergeCktsButton.ToolTip = "Merge selected circuits or move all circuits to a new panel";
+                        mergeCktsButton.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
+                        mergeCktsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
                         if (!RemoveDocumentation)
                         {
-                            presetHavads2.SetContextualHelp(helpForAddin);
+                            mergeCktsButton.SetContextualHelp(helpForAddin);
                         }
 
 
-                        PushButton presetAHavads2 = pb112.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", RibbonFilePath, "Revit.GARRILOR.UpdateCktNameAndRating"));
-                        presetAHavads2.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
-                        presetAHavads2.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
-                        presetAHavads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                        PushButton cktNameAndRatingButton = circuitingPulldown.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", RibbonFilePath, "Revit.GARRILOR.UpdateCktNameAndRating"));
+                        cktNameAndRatingButton.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
+                        cktNameAndRatingButton.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                        cktNameAndRatingButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
                         if (!RemoveDocumentation)
                         {
-                            presetAHavads2.SetContextualHelp(helpForAddin);
+                            cktNameAndRatingButton.SetContextualHelp(helpForAddin);
                         }
-                        PushButton preset2Havads2 = pb112.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", RibbonFilePath, "Revit.GARRILOR.UpdateHomeRunCreator"));
-                        preset2Havads2.ToolTip = "Create a home run for each circuit in the view.";
-                        preset2Havads2.Image = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate16);
-                        preset2Havads2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate32);
+                        PushButton homeRunsButton = circuitingPulldown.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", RibbonFilePath, "Revit.GARRILOR.UpdateHomeRunCreator"));
+                        homeRunsButton.ToolTip = "Create a home run for each circuit in the view.";
+                        homeRunsButton.Image = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate16);
+                        homeRunsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate32);
                         if (!RemoveDocumentation)
                         {
-                            preset2Havads2.SetContextualHelp(helpForAddin);
+                            homeRunsButton.SetContextualHelp(helpForAddin);
                         }
 
                     }
@@ -1396,9 +1396,9 @@ namespace Revit.GARRILOR
 
                 if (!RemoveDocumentation)
                 {
-                    string UpdateSettingsTittle = "Settings";
+                    string UpdateSettingsTitle = "Settings";
 
-                    RibbonPanel updatesettingsPanel = application.CreateRibbonPanel(PanelName, UpdateSettingsTittle);
+                    RibbonPanel updatesettingsPanel = application.CreateRibbonPanel(PanelName, UpdateSettingsTitle);
 
                     if (ShowButton_GetUpdates)
                     {
