@@ -1465,41 +1465,40 @@ namespace Revit.GARRILOR
 
         public void CheckRibbonUpdates()
         {
-            DateTime RevitViewsExportutilitiesFileLastWriteTime = new DateTime();
-            DateTime RevitViewsExportutilitiesServerFileLastWriteTime = new DateTime();
+            DateTime LocalFileLastWriteTime = new DateTime();
+            DateTime ServerFileLastWriteTime = new DateTime();
 
             string RibbonLocalFile = null;
             string RibbonServerFile = null;
 
             //Installed bundle folder
-            string UserAppDataPath2 = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
-            string RibbonCSPathExportutilities = UserAppDataPath2 + "\\Autodesk\\Revit\\Addins\\" + VersionYear + "\\ZenvarexToolsForRevit" + VersionYear + ".bundle\\";
+            string BundleFolderPath = UserAppDataPath + "\\Autodesk\\Revit\\Addins\\" + VersionYear + "\\ZenvarexToolsForRevit" + VersionYear + ".bundle\\";
 
             //Local update launcher
-            string RibbonFilePathExportutilities = null;
-            RibbonFilePathExportutilities = RibbonCSPathExportutilities + "Contents\\UpdateUI" + VersionYear + ".exe";
+            string LocalUpdaterPath = null;
+            LocalUpdaterPath = BundleFolderPath + "Contents\\UpdateUI" + VersionYear + ".exe";
 
             //Network update launcher
-            string RevitUpdateExportUtilitiesPath = null;
-            RevitUpdateExportUtilitiesPath = "";
+            string NetworkUpdaterPath = null;
+            NetworkUpdaterPath = "";
 
-            string FileViewsToUse = null;
+            string NetworkIniPath = null;
 
             if (Environment.UserDomainName.ToUpper() == "GLUMACSH")
             {
-                FileViewsToUse = @"\\fileserver-sh.example\Data\GARNETRA RESOURCE\STANDARDS\Revit\Tools\AddIns\_Installer\RFToolsShanghai.ini";
+                NetworkIniPath = @"\\fileserver-sh.example\Data\GARNETRA RESOURCE\STANDARDS\Revit\Tools\AddIns\_Installer\RFToolsShanghai.ini";
             }
             else
             {
-                FileViewsToUse = @"\\fileserver.example\Revit\Tools\AddIns\_Installer\RFTools.ini";
+                NetworkIniPath = @"\\fileserver.example\Revit\Tools\AddIns\_Installer\RFTools.ini";
             }
 
-            if (File.Exists(FileViewsToUse))
+            if (File.Exists(NetworkIniPath))
             {
                 //Try copy file - to prevent old reads
                 try
                 {
-                    File.Copy(FileViewsToUse, @"C:\Revit\Common\RFTools.ini", true);
+                    File.Copy(NetworkIniPath, @"C:\Revit\Common\RFTools.ini", true);
                 }
                 catch
                 {
@@ -1507,33 +1506,33 @@ namespace Revit.GARRILOR
                 }
 
                 //Read in the file - to find correct path
-                FileStream shanghaiVersionLocal = new FileStream(FileViewsToUse, FileMode.Open, FileAccess.Read);
-                StreamReader getFileLocations = new StreamReader(shanghaiVersionLocal);
+                FileStream networkIniStream = new FileStream(NetworkIniPath, FileMode.Open, FileAccess.Read);
+                StreamReader networkIniReader = new StreamReader(networkIniStream);
                 string line;
                 string refPath = "";
-                while ((line = getFileLocations.ReadLine()) != null)
+                while ((line = networkIniReader.ReadLine()) != null)
                 {
-                    int colorKeyLoc = line.IndexOf("[2019AddinsNetworkPath]=");
-                    if (colorKeyLoc != -1)
+                    int keyIndex = line.IndexOf("[2019AddinsNetworkPath]=");
+                    if (keyIndex != -1)
                     {
                         refPath = line.Substring(24);
-                        RevitUpdateExportUtilitiesPath = refPath + "UpdateUI" + VersionYear + ".exe";
+                        NetworkUpdaterPath = refPath + "UpdateUI" + VersionYear + ".exe";
                     }
                 }
-                getFileLocations.Close();
+                networkIniReader.Close();
 
                 //Copy the update launcher if it is missing or older than the network one
-                if (File.Exists(RibbonFilePathExportutilities) && File.Exists(RevitUpdateExportUtilitiesPath))
+                if (File.Exists(LocalUpdaterPath) && File.Exists(NetworkUpdaterPath))
                 {
-                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonFilePathExportutilities);
-                    RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RevitUpdateExportUtilitiesPath);
+                    LocalFileLastWriteTime = File.GetLastWriteTime(LocalUpdaterPath);
+                    ServerFileLastWriteTime = File.GetLastWriteTime(NetworkUpdaterPath);
 
-                    int valueEXU = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
-                    switch (valueEXU)
+                    int valueUpdater = DateTime.Compare(LocalFileLastWriteTime, ServerFileLastWriteTime);
+                    switch (valueUpdater)
                     {
                         case -1:
                             //Old
-                            File.Copy(RevitUpdateExportUtilitiesPath, RibbonFilePathExportutilities, true);
+                            File.Copy(NetworkUpdaterPath, LocalUpdaterPath, true);
 
                             break;
                         case 1:
@@ -1548,31 +1547,31 @@ namespace Revit.GARRILOR
                 }
                 else
                 {
-                    if (File.Exists(RevitUpdateExportUtilitiesPath))
+                    if (File.Exists(NetworkUpdaterPath))
                     {
-                        File.Copy(RevitUpdateExportUtilitiesPath, RibbonFilePathExportutilities, true);
+                        File.Copy(NetworkUpdaterPath, LocalUpdaterPath, true);
                     }
                 }
 
                 //Start the update launcher if a newer file is found on the network
-                if (File.Exists(RibbonFilePathExportutilities))
+                if (File.Exists(LocalUpdaterPath))
                 {
-                    RibbonLocalFile = RibbonCSPathExportutilities + "Contents\\" + "2019Ribbon.dll";
+                    RibbonLocalFile = BundleFolderPath + "Contents\\" + "2019Ribbon.dll";
                     RibbonServerFile = refPath + "2019Ribbon.dll";
 
-                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
+                    LocalFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
 
                     if (File.Exists(RibbonServerFile))
                     {
-                        RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
+                        ServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
 
-                        int valueRibbon = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
+                        int valueRibbon = DateTime.Compare(LocalFileLastWriteTime, ServerFileLastWriteTime);
                         switch (valueRibbon)
                         {
                             case -1:
                                 //Old
                                 System.Diagnostics.Process RFupdatecheckerProc = new System.Diagnostics.Process();
-                                RFupdatecheckerProc.StartInfo.FileName = RibbonFilePathExportutilities;
+                                RFupdatecheckerProc.StartInfo.FileName = LocalUpdaterPath;
                                 RFupdatecheckerProc.Start();
 
                                 return;
@@ -1588,22 +1587,22 @@ namespace Revit.GARRILOR
                         }
                     }
 
-                    RibbonLocalFile = RibbonCSPathExportutilities + "Contents\\" + "2019Bridge.dll";
+                    RibbonLocalFile = BundleFolderPath + "Contents\\" + "2019Bridge.dll";
                     RibbonServerFile = refPath + "2019Bridge.dll";
 
-                    RevitViewsExportutilitiesFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
+                    LocalFileLastWriteTime = File.GetLastWriteTime(RibbonLocalFile);
 
                     if (File.Exists(RibbonServerFile))
                     {
-                        RevitViewsExportutilitiesServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
+                        ServerFileLastWriteTime = File.GetLastWriteTime(RibbonServerFile);
 
-                        int valueRibbon = DateTime.Compare(RevitViewsExportutilitiesFileLastWriteTime, RevitViewsExportutilitiesServerFileLastWriteTime);
+                        int valueRibbon = DateTime.Compare(LocalFileLastWriteTime, ServerFileLastWriteTime);
                         switch (valueRibbon)
                         {
                             case -1:
                                 //Old
                                 System.Diagnostics.Process RFupdatecheckerProc = new System.Diagnostics.Process();
-                                RFupdatecheckerProc.StartInfo.FileName = RibbonFilePathExportutilities;
+                                RFupdatecheckerProc.StartInfo.FileName = LocalUpdaterPath;
                                 RFupdatecheckerProc.Start();
 
                                 break;
@@ -1622,10 +1621,10 @@ namespace Revit.GARRILOR
             else
             {
                 //If path does not exist and in offline mode - create file to get update path
-                string C3Dpath = null;
-                C3Dpath = "C:\\Revit\\Common\\FilePaths.ini";
+                string FilePathsIniPath = null;
+                FilePathsIniPath = "C:\\Revit\\Common\\FilePaths.ini";
 
-                if (File.Exists(C3Dpath))
+                if (File.Exists(FilePathsIniPath))
                 {
                     File.WriteAllText(@"C:\Revit\Common\RFTools.ini", Ribbon.Properties.Resources.RFTools);
                 }
