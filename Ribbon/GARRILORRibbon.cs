@@ -361,8 +361,8 @@ namespace Revit.GARRILOR
             }
             else
             {
-                string personalF2 = null;
-                personalF2 = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+                string personalFolder = null;
+                personalFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
 
                 //Installed versions
                 string LocalXfmrVersion = null;
@@ -379,23 +379,23 @@ namespace Revit.GARRILOR
                 string WebRibbonVersion = null;
 
                 //Create Revit User Settings Directory
-                string RibboncsPath2 = null;
-                RibboncsPath2 = personalF2 + "\\RFTools Files\\Updates\\";
-                Directory.CreateDirectory(RibboncsPath2);
+                string UpdatesFolderPath = null;
+                UpdatesFolderPath = personalFolder + "\\RFTools Files\\Updates\\";
+                Directory.CreateDirectory(UpdatesFolderPath);
 
                 //Retrieve Version from Update ini
-                string IniFile2 = null;
-                IniFile2 = RibboncsPath2 + "Updates" + VersionYear + ".ini";
+                string LocalIniPath = null;
+                LocalIniPath = UpdatesFolderPath + "Updates" + VersionYear + ".ini";
 
                 //Check if INI file exists already
-                if (File.Exists(IniFile2))
+                if (File.Exists(LocalIniPath))
                 {
                     //Reads current INI set
-                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", IniFile2);
-                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", IniFile2);
-                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", IniFile2);
-                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", IniFile2);
-                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", IniFile2);
+                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", LocalIniPath);
+                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", LocalIniPath);
+                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", LocalIniPath);
+                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", LocalIniPath);
+                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", LocalIniPath);
                 }
                 else
                 {
@@ -403,16 +403,16 @@ namespace Revit.GARRILOR
                     FileRoutines.CreateNewUpdateIni();
 
                     //Read new ini
-                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", IniFile2);
-                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", IniFile2);
-                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", IniFile2);
-                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", IniFile2);
-                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", IniFile2);
+                    LocalXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", LocalIniPath);
+                    LocalAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", LocalIniPath);
+                    LocalBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", LocalIniPath);
+                    LocalFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", LocalIniPath);
+                    LocalRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", LocalIniPath);
                 }
 
                 //Check for Web Updater
-                string WebIniFilePath2 = null;
-                WebIniFilePath2 = RibboncsPath2 + "WebUpdates" + VersionYear + ".ini";
+                string WebIniPath = null;
+                WebIniPath = UpdatesFolderPath + "WebUpdates" + VersionYear + ".ini";
 
                 //Web file gives year of version, year of update, name, which version (file name)
 
@@ -423,7 +423,7 @@ namespace Revit.GARRILOR
                     {
                         client.Proxy = System.Net.WebRequest.DefaultWebProxy;
                         client.Proxy.Credentials = System.Net.CredentialCache.DefaultCredentials;
-                        client.DownloadFile("https://www.zenvarexprojects.com/updates/WebUpdates" + VersionYear + ".ini", WebIniFilePath2);
+                        client.DownloadFile("https://www.zenvarexprojects.com/updates/WebUpdates" + VersionYear + ".ini", WebIniPath);
                     }
 
                 }
@@ -435,14 +435,14 @@ namespace Revit.GARRILOR
                 //Check for User Settings file
                 string versionString = "Temp";
 
-                if (File.Exists(WebIniFilePath2))
+                if (File.Exists(WebIniPath))
                 {
                     //Get versions from web file
-                    WebXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", WebIniFilePath2);
-                    WebAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", WebIniFilePath2);
-                    WebBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", WebIniFilePath2);
-                    WebFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", WebIniFilePath2);
-                    WebRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", WebIniFilePath2);
+                    WebXfmrVersion = ReadValueFromIni(VersionYear + "ParameterXfmr", WebIniPath);
+                    WebAddInsVersion = ReadValueFromIni(VersionYear + "AddIns", WebIniPath);
+                    WebBridgeVersion = ReadValueFromIni(VersionYear + "Bridge", WebIniPath);
+                    WebFormGraphVersion = ReadValueFromIni(VersionYear + "FormGraph", WebIniPath);
+                    WebRibbonVersion = ReadValueFromIni(VersionYear + "Ribbon", WebIniPath);
 
                     //Create version temp which includes versions
                     versionString = WebXfmrVersion + WebAddInsVersion + WebBridgeVersion + WebFormGraphVersion + WebRibbonVersion;
@@ -459,21 +459,21 @@ namespace Revit.GARRILOR
                 }
 
                 //Read settings ini
-                string IniFilePath3ini = personalF2 + "\\RFTools Files\\" + "RFSettings.ini";
+                string SettingsIniPath = personalFolder + "\\RFTools Files\\" + "RFSettings.ini";
 
-                string IniFilePath3SkipVersion = ReadValueFromIni(VersionYear + "UpdateVersionToSkip", IniFilePath3ini);
+                string VersionToSkip = ReadValueFromIni(VersionYear + "UpdateVersionToSkip", SettingsIniPath);
 
                 //If it's the skip version - no reason to continue
-                if (versionString == IniFilePath3SkipVersion)
+                if (versionString == VersionToSkip)
                 {
                     return Result.Succeeded;
                 }
 
                 //For newer versions - Use array
-                string[] filePaths3 = null;
+                string[] filesToUpdate = null;
 
                 const int Size = 1;
-                Array.Resize(ref filePaths3, Size);
+                Array.Resize(ref filesToUpdate, Size);
 
                 int put = 0;
                 put = 0;
@@ -483,32 +483,32 @@ namespace Revit.GARRILOR
                 //ParameterTransformer
                 if (FileRoutines.CompareVersions(WebXfmrVersion, LocalXfmrVersion) > 0)
                 {
-                    Array.Resize(ref filePaths3, put + 1);
-                    filePaths3[put] = VersionYear + "ParameterXfmr" + ".dll";
+                    Array.Resize(ref filesToUpdate, put + 1);
+                    filesToUpdate[put] = VersionYear + "ParameterXfmr" + ".dll";
                     put++;
                 }
 
                 //AddIns
                 if (FileRoutines.CompareVersions(WebAddInsVersion, LocalAddInsVersion) > 0)
                 {
-                    Array.Resize(ref filePaths3, put + 1);
-                    filePaths3[put] = VersionYear + "AddIns" + ".dll";
+                    Array.Resize(ref filesToUpdate, put + 1);
+                    filesToUpdate[put] = VersionYear + "AddIns" + ".dll";
                     put++;
                 }
 
                 //Bridge
                 if (FileRoutines.CompareVersions(WebBridgeVersion, LocalBridgeVersion) > 0)
                 {
-                    Array.Resize(ref filePaths3, put + 1);
-                    filePaths3[put] = VersionYear + "Bridge" + ".dll";
+                    Array.Resize(ref filesToUpdate, put + 1);
+                    filesToUpdate[put] = VersionYear + "Bridge" + ".dll";
                     put++;
                 }
 
                 //Formgraph
                 if (FileRoutines.CompareVersions(WebFormGraphVersion, LocalFormGraphVersion) > 0)
                 {
-                    Array.Resize(ref filePaths3, put + 1);
-                    filePaths3[put] = VersionYear + "FormGraph" + ".dll";
+                    Array.Resize(ref filesToUpdate, put + 1);
+                    filesToUpdate[put] = VersionYear + "FormGraph" + ".dll";
                     put++;
                 }
 
@@ -516,8 +516,8 @@ namespace Revit.GARRILOR
                 bool RibbonUpdated = false;
                 if (FileRoutines.CompareVersions(WebRibbonVersion, LocalRibbonVersion) > 0)
                 {
-                    Array.Resize(ref filePaths3, put + 1);
-                    filePaths3[put] = VersionYear + "Ribbon" + ".dll";
+                    Array.Resize(ref filesToUpdate, put + 1);
+                    filesToUpdate[put] = VersionYear + "Ribbon" + ".dll";
                     put++;
 
                     RibbonUpdated = true;
@@ -534,7 +534,7 @@ namespace Revit.GARRILOR
                 {
                     //Extract the embedded web updater and start it
 
-                    StartWebUpdater(RibboncsPath2);
+                    StartWebUpdater(UpdatesFolderPath);
 
                 }
                 else
@@ -545,7 +545,7 @@ namespace Revit.GARRILOR
                     if (dialogResultSkip == DialogResult.Yes)
                     {
                         //Write to ini version being skipped
-                        FileRoutines.WriteorCreateValueAndIni(IniFilePath3ini, VersionYear + "UpdateVersionToSkip", versionString);
+                        FileRoutines.WriteorCreateValueAndIni(SettingsIniPath, VersionYear + "UpdateVersionToSkip", versionString);
                         System.Windows.Forms.MessageBox.Show("Skipped.  Use the Get Updates button at any time to manually update.  You can also download the latest .exe installer from www.zenvarexprojects.com to receive the latest features.", "RF Tools Update Skipped");
 
                     }
@@ -561,11 +561,11 @@ namespace Revit.GARRILOR
         /// Writes the embedded web updater (the _2019DaltaZa resource) as 2019RFToolsWebUpdtr.exe, in the
         /// updates folder or the temporary folder, and starts it.
         /// </summary>
-        internal static void StartWebUpdater(string RibboncsPath2)
+        internal static void StartWebUpdater(string UpdatesFolderPath)
         {
             try
             {
-                string WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+                string WebUpdaterPath = UpdatesFolderPath + "2019" + "RFToolsWebUpdtr" + ".exe";
 
                 if (WebUpdaterPath.Contains("C:"))
                 {
@@ -595,7 +595,7 @@ namespace Revit.GARRILOR
                     {
 
                         //If no write access, use your folder
-                        WebUpdaterPath = RibboncsPath2 + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        WebUpdaterPath = UpdatesFolderPath + "2019" + "RFToolsWebUpdtr" + ".exe";
                         System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
                     }
 

@@ -17,9 +17,9 @@ namespace Revit.GARRILOR
     {
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
         {
-            string RibboncsPath2 = Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\RFTools Files\\Updates\\";
-            Directory.CreateDirectory(RibboncsPath2);
-            GARRILORRibbon.StartWebUpdater(RibboncsPath2);
+            string UpdatesFolderPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\RFTools Files\\Updates\\";
+            Directory.CreateDirectory(UpdatesFolderPath);
+            GARRILORRibbon.StartWebUpdater(UpdatesFolderPath);
             return Result.Succeeded;
         }
     }
