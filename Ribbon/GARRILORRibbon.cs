@@ -1658,23 +1658,22 @@ namespace Revit.GARRILOR
 
             if (!string.IsNullOrEmpty(FileSystem.Dir(INIPathToRead, FileAttribute.Normal)))
             {
-                Array allLines = null;
-                List<string> MaterialTags = new List<string>();
+                string[] allLines = null;
+                List<string> IniLines = new List<string>();
 
                 allLines = File.ReadAllLines(INIPathToRead);
                 //Create List
-                IEnumerable<string> allLines2 = allLines as IEnumerable<string>;
-                MaterialTags.AddRange(allLines2);
+                IniLines.AddRange(allLines);
 
                 Array.Clear(allLines, 0, allLines.Length);
 
                 //Look for path
                 int i;
-                for (i = 0; i <= MaterialTags.Count - 1; i++)
+                for (i = 0; i <= IniLines.Count - 1; i++)
                 {
-                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Binary) > 0)
+                    if (Strings.InStr(IniLines[i], "[" + ParameterName + "]=", CompareMethod.Binary) > 0)
                     {
-                        ValueToReturn = Strings.Mid(MaterialTags[i], Strings.Len(ParameterName) + 4);
+                        ValueToReturn = Strings.Mid(IniLines[i], Strings.Len(ParameterName) + 4);
                         break;
                     }
                 }
@@ -1686,15 +1685,15 @@ namespace Revit.GARRILOR
         public static bool WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
 
-            Array allLines = null;
-            List<string> MaterialTags = new List<string>();
+            string[] allLines = null;
+            List<string> IniLines = new List<string>();
 
             if (File.Exists(IniFilePath))
             {
                 allLines = File.ReadAllLines(IniFilePath);
 
                 //Create List
-                MaterialTags.AddRange(allLines as IEnumerable<string>);
+                IniLines.AddRange(allLines);
 
                 Array.Clear(allLines, 0, allLines.Length);
 
@@ -1702,12 +1701,9 @@ namespace Revit.GARRILOR
                 int valueIndex;
                 valueIndex = -1;
 
-                int NAV;
-                NAV = 0;
-
-                for (i = 0; i <= MaterialTags.Count - 1; i++)
+                for (i = 0; i <= IniLines.Count - 1; i++)
                 {
-                    if (Strings.InStr(MaterialTags[i], "[" + ParameterName + "]=", CompareMethod.Text) > 0)
+                    if (Strings.InStr(IniLines[i], "[" + ParameterName + "]=", CompareMethod.Text) > 0)
                     {
                         valueIndex = i;
                         break;
@@ -1717,33 +1713,29 @@ namespace Revit.GARRILOR
                 //Add if not existing
                 if (valueIndex == -1)
                 {
-                    MaterialTags.Insert(MaterialTags.Count, "[" + ParameterName + "]=" + ValueToWrite);
+                    IniLines.Insert(IniLines.Count, "[" + ParameterName + "]=" + ValueToWrite);
                 }
                 else
                 {
-                    MaterialTags[valueIndex] = "[" + ParameterName + "]=" + ValueToWrite;
+                    IniLines[valueIndex] = "[" + ParameterName + "]=" + ValueToWrite;
                 }
 
-                allLines = MaterialTags.ToArray();
+                allLines = IniLines.ToArray();
 
                 //Write contents
-                IEnumerable<string> allLines2 = null;
-                allLines2 = allLines as IEnumerable<string>;
-                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+                File.WriteAllLines(IniFilePath, allLines, System.Text.Encoding.Unicode);
 
                 return true;
             }
             else
             {
                 //Add in tag
-                MaterialTags.Add("[" + ParameterName + "]=" + ValueToWrite);
+                IniLines.Add("[" + ParameterName + "]=" + ValueToWrite);
 
-                allLines = MaterialTags.ToArray();
+                allLines = IniLines.ToArray();
 
                 //Write contents
-                IEnumerable<string> allLines2 = null;
-                allLines2 = allLines as IEnumerable<string>;
-                File.WriteAllLines(IniFilePath, allLines2, System.Text.Encoding.Unicode);
+                File.WriteAllLines(IniFilePath, allLines, System.Text.Encoding.Unicode);
 
                 return true;
             }
