@@ -156,10 +156,10 @@ namespace Revit.GARRILOR
                 {
                     string[] ParamArray = line.Split(new char[] { '\t' });
                     string FilePath = ParamArray[0];
-                    string DateStit = "";
+                    string DateString = "";
                     try
                     {
-                        DateStit = ParamArray[4];
+                        DateString = ParamArray[4];
                     }
                     catch (Exception)
                     {
@@ -188,7 +188,7 @@ namespace Revit.GARRILOR
                             FileInfo MyFileInfo = new FileInfo(FilePathFixed);
                             DateTime myDTLastWrite = MyFileInfo.LastWriteTime;
 
-                            string[] DateParam = DateStit.Split(new char[] { '_' });
+                            string[] DateParam = DateString.Split(new char[] { '_' });
 
                             string DYear = DateParam[0];
                             string DMonth = DateParam[1];
