@@ -110,9 +110,6 @@ namespace Revit.GARRILOR
             Autodesk.Revit.ApplicationServices.Application app = obj as Autodesk.Revit.ApplicationServices.Application;
             Autodesk.Revit.UI.UIApplication uiApp = new Autodesk.Revit.UI.UIApplication(app);
 
-            Autodesk.Revit.UI.UIApplication uiApp2 = uiApp;
-
-            Autodesk.Revit.UI.UIDocument uidoc = uiApp2.ActiveUIDocument;
             Autodesk.Revit.DB.Document docTest = args.Document;
 
             bool ReadyForDXL = CheckIfUpdatedExcelFilesExist(docTest);
@@ -166,8 +163,6 @@ namespace Revit.GARRILOR
 
                     }
 
-                    string Newtime = "";
-
                     string FilePathFixed = FilePath;
 
                     if (FilePath.StartsWith("%UserProfile%"))
@@ -219,7 +214,7 @@ namespace Revit.GARRILOR
                         }
                         catch (Exception)
                         {
-                            Newtime = "Unknown";
+
                         }
                     }
 
@@ -351,8 +346,6 @@ namespace Revit.GARRILOR
         //Called at exit of Revit
         public Result OnShutdown(UIControlledApplication application)
         {
-            int DeleteCache = 1;
-
             //If on Garnetra network - Check for Garnetra ini file path with updates
             if (Environment.UserDomainName.ToUpper().Contains("GARNETRA2"))
             {
@@ -476,7 +469,6 @@ namespace Revit.GARRILOR
                 Array.Resize(ref filesToUpdate, Size);
 
                 int put = 0;
-                put = 0;
 
                 //SEE IF FILES ARE NEWER
 
@@ -513,14 +505,11 @@ namespace Revit.GARRILOR
                 }
 
                 //Ribbon
-                bool RibbonUpdated = false;
                 if (FileRoutines.CompareVersions(WebRibbonVersion, LocalRibbonVersion) > 0)
                 {
                     Array.Resize(ref filesToUpdate, put + 1);
                     filesToUpdate[put] = VersionYear + "Ribbon" + ".dll";
                     put++;
-
-                    RibbonUpdated = true;
                 }
 
                 if (put == 0)
@@ -602,7 +591,6 @@ namespace Revit.GARRILOR
                 }
 
                 //Start external updater process
-                string AssemblyPath = typeof(GARRILORRibbon).Assembly.Location.Replace("2019Ribbon.dll", "2019Ribbon.dll");
                 bool DisableVerbRun = false;
 
                 System.Diagnostics.ProcessStartInfo startInfo = new System.Diagnostics.ProcessStartInfo();
