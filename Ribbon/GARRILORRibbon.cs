@@ -554,7 +554,7 @@ namespace Revit.GARRILOR
         {
             try
             {
-                string WebUpdaterPath = UpdatesFolderPath + "2019" + "RFToolsWebUpdtr" + ".exe";
+                string WebUpdaterPath = UpdatesFolderPath + VersionYear + "RFToolsWebUpdtr" + ".exe";
 
                 if (WebUpdaterPath.Contains("C:"))
                 {
@@ -566,7 +566,7 @@ namespace Revit.GARRILOR
                     {
 
                         //Extract if not writable
-                        WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        WebUpdaterPath = Path.GetTempPath() + VersionYear + "RFToolsWebUpdtr" + ".exe";
                         System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
                     }
 
@@ -577,14 +577,14 @@ namespace Revit.GARRILOR
                     try
                     {
                         //Extract so that path does not cause issues
-                        WebUpdaterPath = Path.GetTempPath() + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        WebUpdaterPath = Path.GetTempPath() + VersionYear + "RFToolsWebUpdtr" + ".exe";
                         System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
                     }
                     catch (Exception)
                     {
 
                         //If no write access, use your folder
-                        WebUpdaterPath = UpdatesFolderPath + "2019" + "RFToolsWebUpdtr" + ".exe";
+                        WebUpdaterPath = UpdatesFolderPath + VersionYear + "RFToolsWebUpdtr" + ".exe";
                         System.IO.File.WriteAllBytes(WebUpdaterPath, Ribbon.Properties.Resources._2019DaltaZa);
                     }
 
@@ -874,16 +874,16 @@ namespace Revit.GARRILOR
 
                     string personalSettingsFilePathToUpdate = null;
 
-                    personalSettingsFilePathToUpdate = personalSettingsPath + "\\RFTools Files\\Updates\\" + @"2019" + "UpdatedLibraries\\" + "2019Bridge.dll";
+                    personalSettingsFilePathToUpdate = personalSettingsPath + "\\RFTools Files\\Updates\\" + VersionYear + "UpdatedLibraries\\" + "2019Bridge.dll";
 
                     //Check if diff file is availabel
                     if (File.Exists(personalSettingsFilePathToUpdate))
                     {
                         RibbonFilePath = personalSettingsFilePathToUpdate;
                     }
-                    else if (File.Exists("C:\\RFTools\\" + "2019" + "UpdatedLibraries\\" + "2019Bridge.dll") == true)
+                    else if (File.Exists("C:\\RFTools\\" + VersionYear + "UpdatedLibraries\\" + "2019Bridge.dll") == true)
                     {
-                        personalSettingsFilePathToUpdate = "C:\\RFTools\\" + "2019" + "UpdatedLibraries\\" + "2019Bridge.dll";
+                        personalSettingsFilePathToUpdate = "C:\\RFTools\\" + VersionYear + "UpdatedLibraries\\" + "2019Bridge.dll";
                         RibbonFilePath = personalSettingsFilePathToUpdate;
                     }
 
