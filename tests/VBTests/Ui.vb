@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Answers the program's windows the way a user would. A WinForms timer on the test's own thread
 ''' looks at the open forms; the first step still waiting acts on the form it is meant for, once no
-''' dialog opened after it is still running, and returns True, and the next step waits for its
-''' form. Each action is posted to the form, so a
+''' dialog opened after it is still running or still returning, and returns True, and the next step
+''' waits for its form. Each action is posted to the form, so a
 ''' click that opens another modal window leaves the timer free to answer that one too. A step
 ''' that waits a minute for its form gives up: from then on every open form is closed, and the
 ''' test fails naming that step.
@@ -35,6 +35,10 @@ Public Class Ui
     Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
         Dim all As List(Of Form) = Application.OpenForms.Cast(Of Form).ToList()
         Dim open As List(Of Form) = all.Where(Function(f) f.Visible).ToList()
+        ' A tick can come inside the message loop of a modal window that has just closed, before
+        ' the code that showed it goes on; no step acts then.
+        Dim loops As Integer = New StackTrace().GetFrames().Count(Function(s) s.GetMethod().Name = "RunLoop" AndAlso s.GetMethod().DeclaringType Is GetType(Application))
+        If GaveUp = "" AndAlso loops > all.Where(Function(f) f.Modal).Count() Then open.Clear()
         For Each f As Form In open
             If GaveUp <> "" Then
                 f.BeginInvoke(New Action(AddressOf f.Close))
