@@ -21,9 +21,9 @@ using Ribbon;
 
 namespace Revit.GARRILOR
 {
-    [TransactionAttribute(TransactionMode.Manual)]
-    [RegenerationAttribute(RegenerationOption.Manual)]
-    [JournalingAttribute(JournalingMode.NoCommandData)]
+    [Transaction(TransactionMode.Manual)]
+    [Regeneration(RegenerationOption.Manual)]
+    [Journaling(JournalingMode.NoCommandData)]
     public class GARRILORRibbon : IExternalApplication
     {
 

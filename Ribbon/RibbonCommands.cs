@@ -10,9 +10,9 @@ namespace Revit.GARRILOR
     /// Get Updates button: extracts and starts the web updater now, as the update check at shutdown
     /// does when the user agrees to update.
     /// </summary>
-    [TransactionAttribute(TransactionMode.Manual)]
-    [RegenerationAttribute(RegenerationOption.Manual)]
-    [JournalingAttribute(JournalingMode.NoCommandData)]
+    [Transaction(TransactionMode.Manual)]
+    [Regeneration(RegenerationOption.Manual)]
+    [Journaling(JournalingMode.NoCommandData)]
     public class ManualUpdatesCheck : IExternalCommand
     {
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
@@ -27,9 +27,9 @@ namespace Revit.GARRILOR
     /// <summary>
     /// Documentation button: opens the help page that the ribbon's buttons give as their contextual help.
     /// </summary>
-    [TransactionAttribute(TransactionMode.Manual)]
-    [RegenerationAttribute(RegenerationOption.Manual)]
-    [JournalingAttribute(JournalingMode.NoCommandData)]
+    [Transaction(TransactionMode.Manual)]
+    [Regeneration(RegenerationOption.Manual)]
+    [Journaling(JournalingMode.NoCommandData)]
     public class DocumentationOpen : IExternalCommand
     {
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
